@@ -344,42 +344,7 @@ Module FileRoutines
     ''' <summary>
     ''' This value is the first argument of the status call in GetInquiry.
     ''' </summary>
-    Const Yearnum As Integer = 20
-    ''' <summary>
-    ''' Returns the text that follows the first line holding "[ParameterName]=", or an empty string
-    ''' when the file or the key is missing.
-    ''' </summary>
-    Public Function GetValueFromUpdateIni(ParameterName As String, ByVal INIPathToRead As String) As String
-        GetValueFromUpdateIni = ""
-        ' The assignment just above already set the result to empty, so leaving here returns ""
-        ' for a missing file.
-        If Dir(INIPathToRead) = "" Then
-            Exit Function
-        End If
-
-        Dim ReadINI As Array 'read lines from text file
-        Dim ReadINIList As New List(Of String) 'create list variable for efficiency
-        ' ReadAllLines reads the whole file at once, so a large INI file is held in memory in full
-        ' for the search.
-        ReadINI = System.IO.File.ReadAllLines(INIPathToRead)
-        ReadINIList.AddRange(ReadINI)
-        Array.Clear(ReadINI, 0, ReadINI.Length) 'clear array for memory
-
-        'find search value and get the text that follows it
-        Dim AdtLine As Integer
-        For AdtLine = 0 To ReadINIList.Count - 1
-            ' InStr returns 0 when there is no match, which VB treats as False; a match anywhere
-            ' in the line counts, and the first matching line wins over any duplicates.
-            If InStr(ReadINIList(AdtLine), "[" & ParameterName & "]=") Then
-                ' Mid is 1-based and the offset adds the two brackets, the equals sign and one;
-                ' for the key Path and the line "[Path]=X:\a" it starts at character 8 and returns
-                ' "X:\a".
-                GetValueFromUpdateIni = Mid(ReadINIList(AdtLine), Len(ParameterName) + 4)
-                Exit For
-            End If
-        Next
-        Return GetValueFromUpdateIni
-    End Function
+    Friend Const Yearnum As Integer = 20
 
 #Region "FileInUse"
     ''' <summary>
