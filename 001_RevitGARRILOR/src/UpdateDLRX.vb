@@ -594,3 +594,219 @@ Public Class UpdateDXL
     End Function
 
 End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateSpaceAndZoneTools
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.SpaceAndZoneTools"
+
+        strSource = GetType(Revit.GARRILOR.UpdateSpaceAndZoneTools).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateRemoveFromCkt
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.RemoveFromCkt"
+
+        strSource = GetType(Revit.GARRILOR.UpdateRemoveFromCkt).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateMergeCkts
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.MergeCkts"
+
+        strSource = GetType(Revit.GARRILOR.UpdateMergeCkts).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateOpenProjectFolder
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.OpenProjectFolder"
+
+        strSource = GetType(Revit.GARRILOR.UpdateOpenProjectFolder).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateRunRFAutomator
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.RunRFAutomator"
+
+        strSource = GetType(Revit.GARRILOR.UpdateRunRFAutomator).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.UsingCommandData)>
+Public Class UpdateCSRunner
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+
+        Dim RevitResults As Result
+
+        Dim intAnswer As Integer
+
+        intAnswer = FileRoutines.GetInquiry()
+        If intAnswer = 3 Then
+            Exit Function
+        End If
+
+        Dim strmenu As String, strSource As String
+
+        strmenu = "Revit.GARRILOR.CSRunner"
+
+        strSource = GetType(Revit.GARRILOR.UpdateCSRunner).Assembly.Location.Replace("2020Bridge.dll", "2020AddIns.dll")
+
+        Dim common As New CommonRoutines
+        Dim strNetPath As String = common.GetNetworkPathForDll("2020AddIns.dll")
+
+        FileRoutines.GetFileUpdates(strSource, strNetPath)
+
+        Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
+        Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+
+        Return RevitResults
+
+    End Function
+
+End Class

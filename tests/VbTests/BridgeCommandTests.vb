@@ -38,6 +38,14 @@ Public Class BridgeCommandTests
     End Sub
 
     <Fact>
+    Public Sub UpdateRunRFAutomatorStopsAtTheLicenseNotice()
+        Using Answerer As New DialogAnswerer(DialogAnswerer.Press("Close"))
+            Assert.Equal(Result.Succeeded, RunCommand(CType(GetType(UpdateLicenseInfo).Assembly.CreateInstance("Revit.GARRILOR.UpdateRunRFAutomator"), IExternalCommand), ""))
+            Assert.StartsWith(LicenseNotice, Answerer.Seen.Single())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UpdatePLinkerRunsPLinkerInUpdateOnlyModeWhenTheLicenseIsRefused()
         Dim Output As String = ""
         Using Answerer As New DialogAnswerer(DialogAnswerer.Press("Close"))
