@@ -3,7 +3,7 @@
 # code's backslash paths) and HOME and TMPDIR in a scratch folder (Mono's My Documents is $HOME).
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build RevitSuite.slnx -nologo -v q
+dotnet build RevitSuite.slnx -nologo -v q -clp:ErrorsOnly
 xunit="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 scratch="$(mktemp -d)"
 mkdir -p "$scratch/home" "$scratch/tmp"
