@@ -520,7 +520,7 @@ namespace Revit.GARRILOR
 
                         DialogResult result = System.Windows.Forms.MessageBox.Show("Would you like to skip this update?  You will not be reminded until a newer version is available.", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
                         if (result == System.Windows.Forms.DialogResult.Yes) {
-                            FileRoutines.WriteorCreateValueAndIni(RFSettingsPath, "2020UpdateVersionToSkip", MyWebVersions);
+                            WriteorCreateValueAndIni(RFSettingsPath, "2020UpdateVersionToSkip", MyWebVersions);
                             System.Windows.Forms.MessageBox.Show("Skipped.  Use the Get Updates button at any time to manually update.  You can also download the latest .exe installer from www.contoso.example to receive the latest features.", "RF Tools Update Skipped");
                         }
                     }
