@@ -476,45 +476,7 @@ namespace Revit.GARRILOR
                 } else {
                     DialogResult printDlgResult = System.Windows.Forms.MessageBox.Show("New features for Contoso Tools for Revit are now available.  Would you like to update now?\n\nRelease notes are available using the documentation button or on www.contoso.example", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
                     if (printDlgResult == System.Windows.Forms.DialogResult.Yes) {
-                        try {
-                            string updateEXE = null;
-                            updateEXE = MyDocsDirectoryPath + @"\RFTools Files\Updates\" + VersionYear + "RFToolsWebUpdtr.exe";
-                            if (updateEXE.Contains("C:")) {
-                                try {
-                                    File.WriteAllBytes(updateEXE, Properties.Resources._2020RFToolsWebUpdater);
-                                } catch (Exception EX1) {
-                                    updateEXE = System.IO.Path.GetTempPath() + VersionYear + "RFToolsWebUpdtr.exe";
-                                    File.WriteAllBytes(updateEXE, Properties.Resources._2020RFToolsWebUpdater);
-                                }
-                            } else {
-                                //Copy Temp To Avoid Disabling In Policy Location Used By SecureSettings.ini File
-                                try {
-                                    updateEXE = System.IO.Path.GetTempPath() + VersionYear + "RFToolsWebUpdtr.exe";
-                                    File.WriteAllBytes(updateEXE, Properties.Resources._2020RFToolsWebUpdater);
-                                } catch (Exception EX1) {
-                                    updateEXE = MyDocsDirectoryPath + @"\RFTools Files\Updates\" + VersionYear + "RFToolsWebUpdtr.exe";
-                                    File.WriteAllBytes(updateEXE, Properties.Resources._2020RFToolsWebUpdater);
-                                }
-                            }
-
-                            string RevitRibbonPath = this.GetType().Assembly.Location.Replace(VersionYear + "Ribbon.dll", VersionYear + "Ribbon.dll");
-                            bool FtpMode = false;
-                            ProcessStartInfo info = new ProcessStartInfo();
-                            info.UseShellExecute = true;
-                            info.FileName = updateEXE;
-                            if (FtpMode == false) {
-                                try {
-                                    System.Diagnostics.Process.Start(info);
-                                } catch (Exception EXggg) {
-                                    info.Verb = "";
-                                    System.Diagnostics.Process.Start(info);
-                                }
-                            }
-                        } catch (System.Exception EXggg) {
-                            if (EXggg.Message.Contains("being used")) {
-                            } else {
-                            }
-                        }
+                        ManualUpdatesCheck.StartWebUpdater();
                     } else {
                         // User selected No
 
