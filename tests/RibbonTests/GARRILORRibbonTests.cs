@@ -160,6 +160,31 @@ namespace RibbonTests
             Assert.Equal("CustomCtrl_%CustomCtrl_%RF Tools%Shared Tools%DraftXL", UIApplication.PostedCommands.Single().Name);
         }
 
+        [Fact]
+        public void CheckRibbonUpdatesCopiesTheNetworkIniAndANewerUpdaterFromTheShare()
+        {
+            // The share \\files.example\... maps to /files.example/... here (MONO_IOMAP=all; CI runs as root).
+            string share = "/files.example/Revit/Tools/AddIns/";
+            Directory.CreateDirectory(share + "_Installer");
+            Directory.CreateDirectory(share + "2020");
+            string networkIni = "[2020AddinsNetworkPath]=" + share + "2020/\r\n";
+            File.WriteAllText(share + "_Installer/RFTools.ini", networkIni);
+            File.WriteAllText(share + "2020/UpdateUI2020.exe", "new");
+            string localUpdater = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Autodesk/Revit/Addins/2020/ContosoToolsForRevit2020.bundle/Contents/UpdateUI2020.exe");
+            Directory.CreateDirectory(Path.GetDirectoryName(localUpdater));
+            File.WriteAllText(localUpdater, "old");
+            File.SetLastWriteTime(localUpdater, new DateTime(2019, 1, 1));
+            Directory.CreateDirectory("C:/Revit/Common");
+            try {
+                ribbon.CheckRibbonUpdates();
+                Assert.Equal(networkIni, File.ReadAllText(CommonRoutines.LocalRFToolsIni));
+                Assert.Equal(share + "2020/2020AddIns.dll", new CommonRoutines().GetNetworkPathForDll("2020AddIns.dll"));
+                Assert.Equal("new", File.ReadAllText(localUpdater));
+            } finally {
+                Directory.Delete("/files.example", true);
+            }
+        }
+
         private Result Shutdown() => ribbon.OnShutdown(new UIControlledApplication(controlled));
 
         [Fact]
