@@ -36,13 +36,7 @@ namespace Autodesk.Revit.Attributes
 
 namespace Autodesk.Revit.DB
 {
-    public class ElementSet : System.Collections.IEnumerable
-    {
-        private readonly List<Element> items = new List<Element>();
-        public int Size => items.Count;
-        public bool Insert(Element element) { items.Add(element); return true; }
-        public System.Collections.IEnumerator GetEnumerator() => items.GetEnumerator();
-    }
+    public class ElementSet { }
 
     public class Element
     {
@@ -116,9 +110,8 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
 
     public class Field
     {
-        internal Field(string name, Type type) { FieldName = name; ValueType = type; }
+        internal Field(string name) { FieldName = name; }
         public string FieldName { get; }
-        public Type ValueType { get; }
     }
 
     public class FieldBuilder
@@ -150,7 +143,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
 
         public FieldBuilder AddSimpleField(string fieldName, Type fieldType)
         {
-            var field = new Field(fieldName, fieldType);
+            var field = new Field(fieldName);
             schema.Fields[fieldName] = field;
             return new FieldBuilder(field);
         }
@@ -164,7 +157,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public Entity() { }
         public Entity(Schema schema) { Schema = schema; }
         public Schema Schema { get; }
-        public bool IsValid() => Schema != null;
 
         public T Get<T>(Field field) =>
             values.TryGetValue(field.FieldName, out var value) ? (T)value : default(T);
@@ -195,7 +187,6 @@ namespace Autodesk.Revit.ApplicationServices
         public Application(string versionNumber) { VersionNumber = versionNumber; }
         public string VersionNumber { get; }
         public string VersionBuild => VersionNumber + "0000_0000(x64)";
-        public string VersionName => "Autodesk Revit " + VersionNumber;
         public string Username { get; set; } = Environment.UserName;
         public string LoginUserId { get; set; } = "";
         /// <summary>The open documents, the active (last opened) one last.</summary>
@@ -207,7 +198,6 @@ namespace Autodesk.Revit.ApplicationServices
         private readonly Application application;
         public ControlledApplication(Application application) { this.application = application; }
         public string VersionNumber => application.VersionNumber;
-        public string VersionBuild => application.VersionBuild;
         public event EventHandler<DocumentOpenedEventArgs> DocumentOpened;
         public event EventHandler<ApplicationInitializedEventArgs> ApplicationInitialized;
 
@@ -284,7 +274,6 @@ namespace Autodesk.Revit.UI
     public class ExternalCommandData
     {
         public UIApplication Application { get; set; }
-        public IDictionary<string, string> JournalData { get; set; } = new Dictionary<string, string>();
     }
 
     public class UIDocument
@@ -303,7 +292,6 @@ namespace Autodesk.Revit.UI
 
         /// <summary>host: the commands posted in this session, in order.</summary>
         public static readonly List<RevitCommandId> PostedCommands = new List<RevitCommandId>();
-        public bool CanPostCommand(RevitCommandId commandId) => commandId != null;
         public void PostCommand(RevitCommandId commandId) { PostedCommands.Add(commandId); }
     }
 
