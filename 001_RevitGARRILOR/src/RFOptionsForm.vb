@@ -19,7 +19,7 @@ Public Class RFOptionsForm
     Private ReadOnly SettingsFile As String = SettingsFolder & "\RFSettings.ini"
     Private ReadOnly ToolbarNameBox As New TextBox With {.Name = "ToolbarNameBox", .Location = New Drawing.Point(110, 12), .Width = 250}
     Private ReadOnly ButtonBoxes As New FlowLayoutPanel With {.Name = "ButtonBoxes", .FlowDirection = FlowDirection.TopDown,
-        .Location = New Drawing.Point(12, 44), .Size = New Drawing.Size(360, 280)}
+        .Location = New Drawing.Point(12, 44), .Size = New Drawing.Size(360, 300)}
 
     Public Sub New()
         Text = "Customize Toolbar"
@@ -27,7 +27,7 @@ Public Class RFOptionsForm
         StartPosition = FormStartPosition.CenterScreen
         MaximizeBox = False
         MinimizeBox = False
-        ClientSize = New Drawing.Size(384, 370)
+        ClientSize = New Drawing.Size(384, 390)
 
         ToolbarNameBox.Text = FileRoutines.GetValueFromUpdateIni("ToolBarName", SettingsFile)
         If ToolbarNameBox.Text = "" Then ToolbarNameBox.Text = "RF Tools"
@@ -36,8 +36,8 @@ Public Class RFOptionsForm
                 .Checked = FileRoutines.GetValueFromUpdateIni("ShowButton_" & ButtonKey, SettingsFile).ToLower <> "false"})
         Next
 
-        Dim OKButton As New Button With {.Text = "OK", .Location = New Drawing.Point(216, 335)}
-        Dim CancelFormButton As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Drawing.Point(297, 335)}
+        Dim OKButton As New Button With {.Text = "OK", .Location = New Drawing.Point(216, 355)}
+        Dim CancelFormButton As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Drawing.Point(297, 355)}
         AddHandler OKButton.Click, AddressOf SaveSettings
         Controls.AddRange({New Label With {.Text = "Toolbar name:", .Location = New Drawing.Point(12, 15), .Width = 95}, ToolbarNameBox, ButtonBoxes, OKButton, CancelFormButton})
         AcceptButton = OKButton
