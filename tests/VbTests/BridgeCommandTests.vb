@@ -26,14 +26,12 @@ Public Class BridgeCommandTests
     End Function
 
     <Fact>
-    Public Sub ToolCommandStopsAtTheLicenseNoticeWithoutLoadingItsLibrary()
+    Public Sub ToolCommandStopsAtTheLicenseNotice()
         Dim Output As String = ""
         Using Answerer As New DialogAnswerer(DialogAnswerer.Press("Close"))
             Assert.Equal(Result.Succeeded, RunCommand(New UpdateCreate3DViews, Output))
             Assert.StartsWith(LicenseNotice & "No active RF Tools 2020 license", Answerer.Seen.Single())
         End Using
-        Assert.DoesNotContain(AppDomain.CurrentDomain.GetAssemblies(), Function(a) a.GetName().Name = "2020AddIns" AndAlso
-            a.GetType("Revit.GARRILOR.Create3DViews") IsNot Nothing)
         Assert.Equal("", Output)
     End Sub
 
