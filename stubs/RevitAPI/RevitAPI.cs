@@ -8,29 +8,26 @@ using System.Collections.Generic;
 
 namespace Autodesk.Revit.Attributes
 {
-    public enum TransactionMode { Manual = 1, ReadOnly = 2 }
+    public enum TransactionMode { Manual = 1 }
     public enum RegenerationOption { Manual = 1 }
     public enum JournalingMode { UsingCommandData = 0, NoCommandData = 1 }
 
     [AttributeUsage(AttributeTargets.Class)]
     public class TransactionAttribute : Attribute
     {
-        public TransactionAttribute(TransactionMode mode) { Mode = mode; }
-        public TransactionMode Mode { get; }
+        public TransactionAttribute(TransactionMode mode) { }
     }
 
     [AttributeUsage(AttributeTargets.Class)]
     public class RegenerationAttribute : Attribute
     {
-        public RegenerationAttribute(RegenerationOption option) { Option = option; }
-        public RegenerationOption Option { get; }
+        public RegenerationAttribute(RegenerationOption option) { }
     }
 
     [AttributeUsage(AttributeTargets.Class)]
     public class JournalingAttribute : Attribute
     {
-        public JournalingAttribute(JournalingMode mode) { Mode = mode; }
-        public JournalingMode Mode { get; }
+        public JournalingAttribute(JournalingMode mode) { }
     }
 }
 
@@ -79,34 +76,30 @@ namespace Autodesk.Revit.DB
     public static class ModelPathUtils
     {
         public static string ConvertModelPathToUserVisiblePath(ModelPath path) => path.UserVisiblePath;
-        public static ModelPath ConvertUserVisiblePathToModelPath(string path) => new ModelPath(path, false, Guid.Empty, Guid.Empty);
     }
 
     public class Document
     {
-        /// <summary>host: a model opened from pathName; a central model path makes it workshared.</summary>
-        public Document(ApplicationServices.Application application, string pathName, ModelPath centralModelPath = null)
+        /// <summary>host: a model opened from pathName, not workshared.</summary>
+        public Document(ApplicationServices.Application application, string pathName)
         {
             Application = application;
             PathName = pathName;
-            CentralModelPath = centralModelPath;
         }
 
-        /// <summary>host: the central model this local copy belongs to, or null.</summary>
-        public ModelPath CentralModelPath { get; }
         public ApplicationServices.Application Application { get; }
         public string PathName { get; }
-        public bool IsWorkshared => CentralModelPath != null;
-        public bool IsModelInCloud => CentralModelPath != null && CentralModelPath.ServerPath;
+        public bool IsWorkshared => false;
+        public bool IsModelInCloud => false;
         public ProjectInfo ProjectInformation { get; } = new ProjectInfo();
-        public ModelPath GetWorksharingCentralModelPath() => CentralModelPath;
-        public ModelPath GetCloudModelPath() => IsModelInCloud ? CentralModelPath : null;
+        public ModelPath GetWorksharingCentralModelPath() => null;
+        public ModelPath GetCloudModelPath() => null;
     }
 }
 
 namespace Autodesk.Revit.DB.ExtensibleStorage
 {
-    public enum AccessLevel { Public = 1, Vendor = 2, Application = 3 }
+    public enum AccessLevel { Public = 1, Vendor = 2 }
 
     public class Field
     {
@@ -116,8 +109,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
 
     public class FieldBuilder
     {
-        internal readonly Field Field;
-        internal FieldBuilder(Field field) { Field = field; }
+        internal FieldBuilder() { }
     }
 
     public class Schema
@@ -125,10 +117,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         internal readonly Dictionary<string, Field> Fields = new Dictionary<string, Field>();
         internal Schema(Guid guid) { GUID = guid; }
         public Guid GUID { get; }
-        public string SchemaName { get; internal set; }
-        public string VendorId { get; internal set; }
-        public AccessLevel ReadAccessLevel { get; internal set; }
-        public AccessLevel WriteAccessLevel { get; internal set; }
         public Field GetField(string fieldName) => Fields.TryGetValue(fieldName, out var field) ? field : null;
     }
 
@@ -136,16 +124,15 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
     {
         private readonly Schema schema;
         public SchemaBuilder(Guid guid) { schema = new Schema(guid); }
-        public SchemaBuilder SetReadAccessLevel(AccessLevel level) { schema.ReadAccessLevel = level; return this; }
-        public SchemaBuilder SetWriteAccessLevel(AccessLevel level) { schema.WriteAccessLevel = level; return this; }
-        public SchemaBuilder SetVendorId(string vendorId) { schema.VendorId = vendorId; return this; }
-        public SchemaBuilder SetSchemaName(string name) { schema.SchemaName = name; return this; }
+        public SchemaBuilder SetReadAccessLevel(AccessLevel level) => this;
+        public SchemaBuilder SetWriteAccessLevel(AccessLevel level) => this;
+        public SchemaBuilder SetVendorId(string vendorId) => this;
+        public SchemaBuilder SetSchemaName(string name) => this;
 
         public FieldBuilder AddSimpleField(string fieldName, Type fieldType)
         {
-            var field = new Field(fieldName);
-            schema.Fields[fieldName] = field;
-            return new FieldBuilder(field);
+            schema.Fields[fieldName] = new Field(fieldName);
+            return new FieldBuilder();
         }
 
         public Schema Finish() => schema;
@@ -167,11 +154,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
 
 namespace Autodesk.Revit.DB.Events
 {
-    public class DocumentOpenedEventArgs : EventArgs
-    {
-        public DocumentOpenedEventArgs(Document document) { Document = document; }
-        public Document Document { get; }
-    }
+    public class DocumentOpenedEventArgs : EventArgs { }
 
     public class ApplicationInitializedEventArgs : EventArgs { }
 }
@@ -187,8 +170,8 @@ namespace Autodesk.Revit.ApplicationServices
         public Application(string versionNumber) { VersionNumber = versionNumber; }
         public string VersionNumber { get; }
         public string VersionBuild => VersionNumber + "0000_0000(x64)";
-        public string Username { get; set; } = Environment.UserName;
-        public string LoginUserId { get; set; } = "";
+        public string Username { get; } = Environment.UserName;
+        public string LoginUserId { get; } = "";
         /// <summary>The open documents, the active (last opened) one last.</summary>
         public List<Document> Documents { get; } = new List<Document>();
     }
@@ -209,7 +192,7 @@ namespace Autodesk.Revit.ApplicationServices
         public void RaiseDocumentOpened(Document document)
         {
             application.Documents.Add(document);
-            DocumentOpened?.Invoke(application, new DocumentOpenedEventArgs(document));
+            DocumentOpened?.Invoke(application, new DocumentOpenedEventArgs());
         }
     }
 }
@@ -219,9 +202,9 @@ namespace Autodesk.Revit.UI
     using Autodesk.Revit.ApplicationServices;
     using Autodesk.Revit.DB;
 
-    public enum Result { Cancelled = 1, Succeeded = 0, Failed = -1 }
-    public enum ExternalEventRequest { Accepted = 0, Pending = 1, Denied = 2, TimedOut = 3 }
-    public enum ContextualHelpType { None = 0, ContextId = 1, Url = 2, ChmFile = 3 }
+    public enum Result { Succeeded = 0, Failed = -1 }
+    public enum ExternalEventRequest { Accepted = 0 }
+    public enum ContextualHelpType { Url = 2 }
 
     public interface IExternalCommand
     {
@@ -297,9 +280,7 @@ namespace Autodesk.Revit.UI
 
     public class ContextualHelp
     {
-        public ContextualHelp(ContextualHelpType helpType, string helpPath) { HelpType = helpType; HelpPath = helpPath; }
-        public ContextualHelpType HelpType { get; }
-        public string HelpPath { get; set; }
+        public ContextualHelp(ContextualHelpType helpType, string helpPath) { }
     }
 
     public abstract class RibbonItemData
@@ -314,21 +295,14 @@ namespace Autodesk.Revit.UI
 
     public abstract class ButtonData : RibbonItemData
     {
-        protected ButtonData(string name, string text) : base(name) { Text = text; }
-        public string Text { get; set; }
+        protected ButtonData(string name, string text) : base(name) { }
         public System.Windows.Media.ImageSource Image { get; set; }
         public System.Windows.Media.ImageSource LargeImage { get; set; }
     }
 
     public class PushButtonData : ButtonData
     {
-        public PushButtonData(string name, string text, string assemblyName, string className) : base(name, text)
-        {
-            AssemblyName = assemblyName;
-            ClassName = className;
-        }
-        public string AssemblyName { get; set; }
-        public string ClassName { get; set; }
+        public PushButtonData(string name, string text, string assemblyName, string className) : base(name, text) { }
     }
 
     public class PulldownButtonData : ButtonData
@@ -359,45 +333,29 @@ namespace Autodesk.Revit.UI
     {
         internal RibbonButton(ButtonData data) : base(data)
         {
-            ItemText = data.Text;
             Image = data.Image;
             LargeImage = data.LargeImage;
         }
-        public string ItemText { get; set; }
         public System.Windows.Media.ImageSource Image { get; set; }
         public System.Windows.Media.ImageSource LargeImage { get; set; }
     }
 
     public class PushButton : RibbonButton
     {
-        internal PushButton(PushButtonData data) : base(data)
-        {
-            AssemblyName = data.AssemblyName;
-            ClassName = data.ClassName;
-        }
-        public string AssemblyName { get; set; }
-        public string ClassName { get; set; }
+        internal PushButton(PushButtonData data) : base(data) { }
     }
 
     public class PulldownButton : RibbonButton
     {
-        private readonly List<PushButton> items = new List<PushButton>();
         internal PulldownButton(PulldownButtonData data) : base(data) { }
-        public IList<PushButton> GetItems() => items;
-
-        public PushButton AddPushButton(PushButtonData buttonData)
-        {
-            var button = new PushButton(buttonData);
-            items.Add(button);
-            return button;
-        }
+        public PushButton AddPushButton(PushButtonData buttonData) => new PushButton(buttonData);
     }
 
     public class RibbonPanel
     {
         private readonly List<RibbonItem> items = new List<RibbonItem>();
         internal RibbonPanel(string name) { Name = name; }
-        public string Name { get; set; }
+        public string Name { get; }
         public IList<RibbonItem> GetItems() => items;
 
         public RibbonItem AddItem(RibbonItemData itemData)
