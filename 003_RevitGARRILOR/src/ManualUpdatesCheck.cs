@@ -17,7 +17,7 @@ namespace Revit.GARRILOR
     [Journaling(JournalingMode.UsingCommandData)]
     public class ManualUpdatesCheck : IExternalCommand
     {
-        public const string VersionYear = GARRILORRibbon.VersionYear;
+        private const string VersionYear = GARRILORRibbon.VersionYear;
 
         public Result Execute(ExternalCommandData commandData, ref string message, ElementSet elements) {
             StartWebUpdater();
