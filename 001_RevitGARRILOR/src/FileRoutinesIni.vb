@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' The INI routines of FileRoutines. Both the bridge (2020Bridge.dll) and the web updater, which
+''' The INI routines of FileRoutines, and the comparison of the versions they read. Both the bridge (2020Bridge.dll) and the web updater, which
 ''' runs alone, compile this file; in each it joins the module under that part's root namespace.
 ''' </summary>
 Partial Public Module FileRoutines
@@ -69,4 +69,17 @@ Partial Public Module FileRoutines
         Directory.CreateDirectory(UpdatesFolder)
         File.WriteAllLines(UpdatesFolder & "Updates2020.ini", {"[2020ParameterXfmr]=1.0.0", "[2020AddIns]=1.0.0", "[2020Bridge]=1.0.0", "[2020FormGraph]=1.0.0", "[2020Ribbon]=1.0.0"})
     End Sub
+
+    ''' <summary>
+    ''' True when WebVersion is newer than CurrentVersion, compared part by part as numbers, so that
+    ''' 1.10.0 is newer than 1.9.0; values that are not versions, such as a missing key's "", are
+    ''' compared as text.
+    ''' </summary>
+    Public Function IsNewerVersion(ByVal WebVersion As String, ByVal CurrentVersion As String) As Boolean
+        Dim Web As Version = Nothing, Current As Version = Nothing
+        If Version.TryParse(WebVersion, Web) AndAlso Version.TryParse(CurrentVersion, Current) Then
+            Return Web > Current
+        End If
+        Return WebVersion > CurrentVersion
+    End Function
 End Module

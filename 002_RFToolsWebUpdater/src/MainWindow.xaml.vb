@@ -186,27 +186,27 @@ StartMain:
         Dim intUpdates2020 As Integer
         intUpdates2020 = 0
 
-        If WebVersion_ParameterXfmr > CurrentVersion_ParameterXfmr Or PerformForceUpdate Or PerUserPermissionError = True Then
+        If FileRoutines.IsNewerVersion(WebVersion_ParameterXfmr, CurrentVersion_ParameterXfmr) Or PerformForceUpdate Or PerUserPermissionError = True Then
             ReDim Preserve arrUpdates2020(intUpdates2020)
             arrUpdates2020(intUpdates2020) = "2020ParameterXfmr.dll"
             intUpdates2020 = intUpdates2020 + 1
         End If
-        If WebVersion_AddIns > CurrentVersion_AddIns Or PerformForceUpdate Or PerUserPermissionError = True Then
+        If FileRoutines.IsNewerVersion(WebVersion_AddIns, CurrentVersion_AddIns) Or PerformForceUpdate Or PerUserPermissionError = True Then
             ReDim Preserve arrUpdates2020(intUpdates2020)
             arrUpdates2020(intUpdates2020) = "2020AddIns.dll"
             intUpdates2020 = intUpdates2020 + 1
         End If
-        If WebVersion_Bridge > CurrentVersion_Bridge Or PerformForceUpdate Or PerUserPermissionError = True Then
+        If FileRoutines.IsNewerVersion(WebVersion_Bridge, CurrentVersion_Bridge) Or PerformForceUpdate Or PerUserPermissionError = True Then
             ReDim Preserve arrUpdates2020(intUpdates2020)
             arrUpdates2020(intUpdates2020) = "2020Bridge.dll"
             intUpdates2020 = intUpdates2020 + 1
         End If
-        If WebVersion_FormGraph > CurrentVersion_FormGraph Or PerformForceUpdate Or PerUserPermissionError = True Then
+        If FileRoutines.IsNewerVersion(WebVersion_FormGraph, CurrentVersion_FormGraph) Or PerformForceUpdate Or PerUserPermissionError = True Then
             ReDim Preserve arrUpdates2020(intUpdates2020)
             arrUpdates2020(intUpdates2020) = "2020FormGraph.dll"
             intUpdates2020 = intUpdates2020 + 1
         End If
-        If WebVersion_Ribbon > CurrentVersion_Ribbon Or PerformForceUpdate Then
+        If FileRoutines.IsNewerVersion(WebVersion_Ribbon, CurrentVersion_Ribbon) Or PerformForceUpdate Then
             ReDim Preserve arrUpdates2020(intUpdates2020)
             arrUpdates2020(intUpdates2020) = "2020Ribbon.dll"
             intUpdates2020 = intUpdates2020 + 1
@@ -245,7 +245,7 @@ StartUpdate:
                         FileOpen(ParameterXfmr, DownloadPath & "2020ParameterXfmr.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(ParameterXfmr)
                     Catch ex As Exception
-                        If ex.Message.ToLower.Contains("is denied.") Then
+                        If TypeOf ex Is UnauthorizedAccessException Then
                             PerUserPermissionError = True
                             GoTo StartMain
                         End If
@@ -257,7 +257,7 @@ StartUpdate:
                         FileOpen(AddIns, DownloadPath & "2020AddIns.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(AddIns)
                     Catch ex As Exception
-                        If ex.Message.ToLower.Contains("is denied.") Then
+                        If TypeOf ex Is UnauthorizedAccessException Then
                             PerUserPermissionError = True
                             GoTo StartMain
                         End If
@@ -269,7 +269,7 @@ StartUpdate:
                         FileOpen(Bridge, DownloadPath & "2020Bridge.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(Bridge)
                     Catch ex As Exception
-                        If ex.Message.ToLower.Contains("is denied.") Then
+                        If TypeOf ex Is UnauthorizedAccessException Then
                             PerUserPermissionError = True
                             GoTo StartMain
                         End If
@@ -281,7 +281,7 @@ StartUpdate:
                         FileOpen(FomGraph, DownloadPath & "2020FormGraph.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(FomGraph)
                     Catch ex As Exception
-                        If ex.Message.ToLower.Contains("is denied.") Then
+                        If TypeOf ex Is UnauthorizedAccessException Then
                             PerUserPermissionError = True
                             GoTo StartMain
                         End If
@@ -302,6 +302,8 @@ StartUpdate:
                 Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
                 If MyFileDownload.DownloadFileWithProgress("https://www.addin-vendor.example/updates/" & foo, DownloadPath & foo) Then
                     DownloadedFiles.Add(foo)
+                Else
+                    UpdateError = True
                 End If
                 i += 1
             Next
@@ -339,7 +341,7 @@ RetryThisFile:
                         FileOpen(TestLocked, FileCopyDest, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(TestLocked)
                     Catch ex As Exception
-                        If ex.Message.ToLower.Contains("is denied.") Then
+                        If TypeOf ex Is UnauthorizedAccessException Then
                             If PerUserPermissionError = True Or foo.Contains("2020Ribbon") = True Then
                                 'Do nothing - this allows non-admin install files to install!
                                 GoTo ProceedWithCopy
@@ -427,6 +429,7 @@ ContinueCopyingFiles:
             If Not QuietInstall Then
                 MsgBox("Error: " & ex.Message)
             End If
+            UpdateError = True
         End Try
 
         If UpdateError Then
@@ -489,7 +492,7 @@ SkipToDoWorkEnd:
     End Sub
     Private Sub ForceUpdateButton_Click(sender As Object, e As Windows.RoutedEventArgs) Handles ForceUpdateButton.Click
         PerformForceUpdate = True
-        BackgroundWorker.RunWorkerAsync()
+        If Not BackgroundWorker.IsBusy Then BackgroundWorker.RunWorkerAsync()
     End Sub
     Private Sub ProxyLabel_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles ProxyLabel.MouseDown
         Dim ShowProxy As New ProxySettings

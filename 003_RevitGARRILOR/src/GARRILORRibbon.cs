@@ -440,32 +440,32 @@ namespace Revit.GARRILOR
                 Array.Resize(ref MyUpdatesAvailable, 1);
                 int MyUpdatesAvailableIndex = 0;
                 MyUpdatesAvailableIndex = 0;
-                if (System.String.Compare(MyParameterTransformerWebVersion, MyParameterTransformerVersion) > 0) {
+                if (FileRoutines.IsNewerVersion(MyParameterTransformerWebVersion, MyParameterTransformerVersion)) {
                     Array.Resize(ref MyUpdatesAvailable, MyUpdatesAvailableIndex + 1);
                     MyUpdatesAvailable[MyUpdatesAvailableIndex] = VersionYear + "ParameterXfmr.dll";
                     MyUpdatesAvailableIndex = MyUpdatesAvailableIndex + 1;
                 }
 
-                if (System.String.Compare(MyAddInManagerWebVersion, MyAddInManagerVersion) > 0) {
+                if (FileRoutines.IsNewerVersion(MyAddInManagerWebVersion, MyAddInManagerVersion)) {
                     Array.Resize(ref MyUpdatesAvailable, MyUpdatesAvailableIndex + 1);
                     MyUpdatesAvailable[MyUpdatesAvailableIndex] = VersionYear + "AddIns.dll";
                     MyUpdatesAvailableIndex = MyUpdatesAvailableIndex + 1;
                 }
 
-                if (System.String.Compare(MyBridgeWebVersion, MyBridgeVersion) > 0) {
+                if (FileRoutines.IsNewerVersion(MyBridgeWebVersion, MyBridgeVersion)) {
                     Array.Resize(ref MyUpdatesAvailable, MyUpdatesAvailableIndex + 1);
                     MyUpdatesAvailable[MyUpdatesAvailableIndex] = VersionYear + "Bridge.dll";
                     MyUpdatesAvailableIndex = MyUpdatesAvailableIndex + 1;
                 }
 
-                if (System.String.Compare(MyFormGraphWebVersion, MyFormGraphVersion) > 0) {
+                if (FileRoutines.IsNewerVersion(MyFormGraphWebVersion, MyFormGraphVersion)) {
                     Array.Resize(ref MyUpdatesAvailable, MyUpdatesAvailableIndex + 1);
                     MyUpdatesAvailable[MyUpdatesAvailableIndex] = VersionYear + "FormGraph.dll";
                     MyUpdatesAvailableIndex = MyUpdatesAvailableIndex + 1;
                 }
 
                 bool NeedUpdater = false;
-                if (System.String.Compare(MyRibbonWebVersion, MyRibbonVersion) > 0) {
+                if (FileRoutines.IsNewerVersion(MyRibbonWebVersion, MyRibbonVersion)) {
                     Array.Resize(ref MyUpdatesAvailable, MyUpdatesAvailableIndex + 1);
                     MyUpdatesAvailable[MyUpdatesAvailableIndex] = VersionYear + "Ribbon.dll";
                     MyUpdatesAvailableIndex = MyUpdatesAvailableIndex + 1;

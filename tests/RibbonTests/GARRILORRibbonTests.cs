@@ -202,6 +202,19 @@ namespace RibbonTests
         }
 
         [Fact]
+        public void AWebVersionWithATwoDigitPartIsNewerThanTheSameWithOneDigit()
+        {
+            // Offline, the web versions are the built-in ones: ParameterXfmr 1.0.0.12, AddIns 1.0.0.13 and so on.
+            Directory.CreateDirectory(Path.Combine(RFToolsFiles, "Updates"));
+            File.WriteAllLines(Path.Combine(RFToolsFiles, "Updates", "Updates2020.ini"), new[] { "[2020ParameterXfmr]=1.0.0.9", "[2020AddIns]=1.0.0.13", "[2020Bridge]=1.0.0.04", "[2020FormGraph]=1.0.0.01", "[2020Ribbon]=1.0.0.06" });
+            using (var answerer = new DialogAnswerer("No", "No"))
+            {
+                Assert.Equal(Result.Succeeded, Shutdown());
+                Assert.StartsWith("RF Tools Update: New features", answerer.Seen.FirstOrDefault());
+            }
+        }
+
+        [Fact]
         public void NoThenSkipRecordsTheVersionSetAndASkippedSetAsksNothing()
         {
             using (var answerer = new DialogAnswerer("No", "Yes", "OK"))
