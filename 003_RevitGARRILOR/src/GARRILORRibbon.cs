@@ -134,7 +134,7 @@ namespace Revit.GARRILOR
 
             UIApplication uiApp = new UIApplication(app);
             UIDocument uiDoc = uiApp.ActiveUIDocument;
-            Document ActiveDocument = uiDoc.Document;
+            Document ActiveDocument = args.Document;
 
             try {
 
@@ -154,9 +154,9 @@ namespace Revit.GARRILOR
                         string ProjectGUID = "";
                         string ModelGUID = "";
                         string Region = "";
-                        string MyUserID = uiDoc.Document.Application.LoginUserId.ToString();
+                        string MyUserID = ActiveDocument.Application.LoginUserId.ToString();
                         string CacheFolderPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData);
-                        CacheFolderPath = CacheFolderPath + @"\Autodesk\Revit\Autodesk Revit " + uiDoc.Document.Application.VersionNumber + @"\CollaborationCache\" + MyUserID + @"\";
+                        CacheFolderPath = CacheFolderPath + @"\Autodesk\Revit\Autodesk Revit " + ActiveDocument.Application.VersionNumber + @"\CollaborationCache\" + MyUserID + @"\";
                         bool ServerBasedC2CFound = false;
                         if ((MyCentralModelPath != null)) {
                             if ((MyCentralModelPath.ServerPath)) {
@@ -321,7 +321,7 @@ namespace Revit.GARRILOR
                 schemaBuilder.SetVendorId("RUSH");
                 FieldBuilder fieldBuilder_value = schemaBuilder.AddSimpleField("RFSharedFilesPath", typeof(string));
                 schemaBuilder.SetSchemaName("RFProjects");
-                Schema MySchema = schemaBuilder.Finish();
+                Schema MySchema = Schema.Lookup(new Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD")) ?? schemaBuilder.Finish();
                 // read element from Revit document and CHECK Get if entity is exists for schema or not. 
                 // if entity is exist the get value of string field 
                 var MyEntity = new Entity(MySchema);
@@ -1151,8 +1151,16 @@ namespace Revit.GARRILOR
         }
         #region Convert Photo To BitmapSource
 
+        [System.Runtime.InteropServices.DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
         private System.Windows.Media.Imaging.BitmapSource LoadBitmap(System.Drawing.Bitmap source) {
-            return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(source.GetHbitmap(), IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions());
+            IntPtr hBitmap = source.GetHbitmap();
+            try {
+                return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions());
+            } finally {
+                DeleteObject(hBitmap);
+            }
         }
         #endregion
 
@@ -1289,7 +1297,11 @@ namespace Revit.GARRILOR
                 string MyRFFilePaths = null;
                 MyRFFilePaths = "C:\\Revit\\Common\\FilePaths.ini";
                 if (File.Exists(MyRFFilePaths)) {
-                    System.IO.File.WriteAllText(AddinNetworkPathIniPath, Properties.Resources.RFTools);	//To Shanghai Network Location
+                    try {
+                        System.IO.File.WriteAllText(AddinNetworkPathIniPath, Properties.Resources.RFTools);	//To Shanghai Network Location
+                    } catch {
+                        //do nothing, continue
+                    }
                 }
             }
         }

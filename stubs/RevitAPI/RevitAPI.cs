@@ -115,8 +115,18 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
     public class Schema
     {
         internal readonly Dictionary<string, Field> Fields = new Dictionary<string, Field>();
+        /// <summary>The schemas finished in this session, as Revit holds them in memory.</summary>
+        private static readonly Dictionary<Guid, Schema> InMemory = new Dictionary<Guid, Schema>();
         internal Schema(Guid guid) { GUID = guid; }
         public Guid GUID { get; }
+        public static Schema Lookup(Guid guid) => InMemory.TryGetValue(guid, out var schema) ? schema : null;
+
+        internal static Schema Register(Schema schema)
+        {
+            if (InMemory.ContainsKey(schema.GUID))
+                throw new InvalidOperationException("A different Schema with a matching identity already exists.");
+            return InMemory[schema.GUID] = schema;
+        }
         public Field GetField(string fieldName) => Fields.TryGetValue(fieldName, out var field) ? field : null;
     }
 
@@ -135,7 +145,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
             return new FieldBuilder();
         }
 
-        public Schema Finish() => schema;
+        public Schema Finish() => Schema.Register(schema);
     }
 
     public class Entity
@@ -154,7 +164,11 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
 
 namespace Autodesk.Revit.DB.Events
 {
-    public class DocumentOpenedEventArgs : EventArgs { }
+    public class DocumentOpenedEventArgs : EventArgs
+    {
+        internal DocumentOpenedEventArgs(Document document) { Document = document; }
+        public Document Document { get; }
+    }
 
     public class ApplicationInitializedEventArgs : EventArgs { }
 }
@@ -172,7 +186,7 @@ namespace Autodesk.Revit.ApplicationServices
         public string VersionBuild => VersionNumber + "0000_0000(x64)";
         public string Username { get; } = Environment.UserName;
         public string LoginUserId { get; } = "";
-        /// <summary>The open documents, the active (last opened) one last.</summary>
+        /// <summary>The documents open in a view, the active (last opened) one last.</summary>
         public List<Document> Documents { get; } = new List<Document>();
     }
 
@@ -188,11 +202,14 @@ namespace Autodesk.Revit.ApplicationServices
         public void RaiseApplicationInitialized() =>
             ApplicationInitialized?.Invoke(application, new ApplicationInitializedEventArgs());
 
-        /// <summary>host: opens the document (it becomes the active one) and raises DocumentOpened.</summary>
-        public void RaiseDocumentOpened(Document document)
+        /// <summary>
+        /// host: opens the document and raises DocumentOpened. In a view it becomes the active one;
+        /// without (opened through the API) the active document stays as it was.
+        /// </summary>
+        public void RaiseDocumentOpened(Document document, bool inView = true)
         {
-            application.Documents.Add(document);
-            DocumentOpened?.Invoke(application, new DocumentOpenedEventArgs());
+            if (inView) application.Documents.Add(document);
+            DocumentOpened?.Invoke(application, new DocumentOpenedEventArgs(document));
         }
     }
 }

@@ -108,11 +108,13 @@ namespace RibbonTests
             controlled.DocumentOpened += ribbon.OnOpen;
             controlled.RaiseDocumentOpened(new Document(app, Path.Combine(Models, "Tower.rvt")));
             controlled.RaiseDocumentOpened(new Document(app, Path.Combine(Models, "Annex.rvt")));
+            controlled.RaiseDocumentOpened(new Document(app, Path.Combine(Models, "Linked.rvt")), inView: false);
 
             string[] history = File.ReadAllLines(Path.Combine(RFToolsFiles, "RFAutomation", "ModelOpenHistory.txt"), Encoding.Unicode);
-            Assert.Equal(2, history.Length);
+            Assert.Equal(3, history.Length);
             Assert.Contains("\tTower.rvt\t" + Path.Combine(Models, "Tower.rvt") + "\t2020\t", history[0]);
             Assert.Contains("\tAnnex.rvt\t", history[1]);
+            Assert.Contains("\tLinked.rvt\t", history[2]);
         }
 
         [Fact]
@@ -139,9 +141,8 @@ namespace RibbonTests
             Document model = ModelWithDraftXLList(shared, (Path.Combine(Models, "Missing.xlsx"), new DateTime(2020, 1, 1)));
             Assert.False(ribbon.CheckIfUpdatedExcelFilesExist(model));
 
-            var builder = new SchemaBuilder(new Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD"));
-            builder.AddSimpleField("RFSharedFilesPath", typeof(string));
-            Schema schema = builder.Finish();
+            // The first read above already put the schema in memory, as a second model's read finds it.
+            Schema schema = Schema.Lookup(new Guid("DF0080CB-DA99-40DC-9415-E53F280AA1FD"));
             var entity = new Entity(schema);
             entity.Set(schema.GetField("RFSharedFilesPath"), shared + "/");
             model.ProjectInformation.SetEntity(entity);
