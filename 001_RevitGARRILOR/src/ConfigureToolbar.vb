@@ -15,6 +15,7 @@ Public Class ConfigureToolbar
     Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
         Dim myForm As New RFOptionsForm
         myForm.ShowDialog()
+        myForm.Dispose()
         ' The dialog's outcome is never read, so every run returns the zero value of Result.
         Return Nothing
     End Function

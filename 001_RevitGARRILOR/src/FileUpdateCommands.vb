@@ -73,9 +73,11 @@ Public Class UpdateRaytraceMoveDown
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            ' message is copied into a new argument array, so any text the invoked Execute writes
-            ' back stays in that array and does not reach Revit's message.
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            ' Any text the invoked Execute writes into its message argument is copied back to
+            ' Revit's message from the argument array.
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -97,7 +99,9 @@ Public Class UpdateRaytraceMoveUp
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -121,7 +125,9 @@ Public Class UpdateCADLineWeightFile
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -143,7 +149,9 @@ Public Class UpdateElecFixtureCktTagger
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -169,7 +177,9 @@ Public Class UpdateHomeRunCreator
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -195,7 +205,9 @@ Public Class UpdateTrainingSurvey
             GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
             Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
     End Function
 End Class
@@ -226,7 +238,9 @@ Public Class UpdateFamilyLoadForm
                 GetFileUpdates(LocalAddinsDLLPath, NetworkAddinsDLLPath)
                 Dim asm As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(LocalAddinsDLLPath)
                 Dim obj As Object = asm.CreateInstance(InternalClassLocal)
-                Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+                Dim ExecuteArgs As Object() = {revit, message, elements}
+                Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+                message = ExecuteArgs(1)
             End If
         End If
     End Function
@@ -329,7 +343,9 @@ Public Class UpdateAshraeViewer
             Dim obj As Object = asm.CreateInstance(InternalClassLocal)
             ' The viewer's class lives in its own namespace, not under Revit.GARRILOR, and
             ' receives the original Revit arguments.
-            Return obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, {revit, message, elements})
+            Dim ExecuteArgs As Object() = {revit, message, elements}
+            Execute = obj.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, obj, ExecuteArgs)
+            message = ExecuteArgs(1)
         End If
 
     End Function

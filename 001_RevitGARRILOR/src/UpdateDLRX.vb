@@ -37,7 +37,9 @@ Public Class UpdateShowSelection
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -74,7 +76,9 @@ Public Class UpdateCktNameAndRating
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -258,7 +262,9 @@ Public Class UpdateFreeMove
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -295,7 +301,9 @@ Public Class UpdateCircuitTagForSchedule
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -332,7 +340,9 @@ Public Class UpdateRaytraceMoveToClosestWall
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -368,7 +378,9 @@ Public Class UpdateRaytraceElementCreatorSub
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -405,7 +417,9 @@ Public Class UpdateOpenSelectedLink
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -442,7 +456,9 @@ Public Class UpdateReloadCADLink
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -479,7 +495,9 @@ Public Class UpdateOtherTool2
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -516,7 +534,9 @@ Public Class UpdateSetRevitIniValues
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -623,7 +643,9 @@ Public Class UpdateSpaceAndZoneTools
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -659,7 +681,9 @@ Public Class UpdateRemoveFromCkt
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -695,7 +719,9 @@ Public Class UpdateMergeCkts
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -731,7 +757,9 @@ Public Class UpdateOpenProjectFolder
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -767,7 +795,9 @@ Public Class UpdateRunRFAutomator
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 
@@ -803,7 +833,9 @@ Public Class UpdateCSRunner
 
         Dim RDLAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(strSource)
         Dim ExtEvent As Object = RDLAssembly.CreateInstance(strmenu)
-        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, {revit, message, elements})
+        Dim ExecuteArgs As Object() = {revit, message, elements}
+        RevitResults = ExtEvent.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ExtEvent, ExecuteArgs)
+        message = ExecuteArgs(1)
 
         Return RevitResults
 

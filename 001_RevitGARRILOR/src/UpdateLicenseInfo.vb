@@ -16,6 +16,7 @@ Public Class UpdateLicenseInfo
         ' ShowDialog blocks until the form closes; how it was closed is ignored, and Nothing
         ' converts to the zero value of Result.
         myForm.ShowDialog()
+        myForm.Dispose()
         Return Nothing
     End Function
 

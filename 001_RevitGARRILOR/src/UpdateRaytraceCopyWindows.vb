@@ -38,6 +38,7 @@ Public Class UpdateRaytraceCopyWindows
             params(1) = message
             params(2) = elements
             Dim myResult As Result = myInstance.GetType().InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, myInstance, params)
+            message = params(1)
             Return myResult
         End If
         Return Nothing

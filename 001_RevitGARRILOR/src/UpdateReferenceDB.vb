@@ -38,6 +38,7 @@ Public Class UpdateReferenceDB
             ' CreateInstance returns Nothing when ReferenceDB is not in the library, and GetType
             ' then throws; otherwise the returned Object is converted to Result at run time.
             Dim myResult As Result = myInstance.GetType().InvokeMember("Execute", System.Reflection.BindingFlags.InvokeMethod, Nothing, myInstance, params)
+            message = params(1)
             Return myResult
         End If
         Return Nothing
