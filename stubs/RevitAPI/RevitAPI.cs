@@ -1,8 +1,8 @@
 // Stand-in for the Revit 2020 API (Autodesk.Revit.*), the host program that is not rebuilt here.
 // It holds only the types and members that the three parts call, with Revit's own names, signatures
 // and enum values. It is plain: it keeps what it is given (documents, schemas, ribbon items, event
-// handlers, posted commands) so that the add-in's code runs on it. Members marked "host" are not Revit's API:
-// the host example (stubs/RevitHost) uses them to do Revit's part.
+// handlers, posted commands) so that the add-in's code runs on it. Members marked "host" are not
+// Revit's API: the host example (stubs/RevitHost) uses them to do Revit's part.
 using System;
 using System.Collections.Generic;
 
