@@ -697,11 +697,11 @@ namespace Revit.GARRILOR
             }
 
             if (ShowParameterXferToolButton) {
-                PushButtonData KFF = new PushButtonData("ParameterTransformer", "Model Manager\n/Parameter Transformer", MyAssemblyPath, "Revit.GARRILOR.Updateparametermodifier");
-                PushButton KWF = panel2020.AddItem(KFF) as PushButton;
-                KWF.ToolTip = "Export and import data to/from Excel. Advanced filtering of elements based on parameter or property values.  Modify parameter data of multiple families and categories simultaneously.";
-                KWF.Image = LoadBitmap(Properties.Resources.ParameterTransformer16);
-                KWF.LargeImage = LoadBitmap(Properties.Resources.ParameterTransformer32);
+                PushButtonData ParameterTransformerButtonData = new PushButtonData("ParameterTransformer", "Model Manager\n/Parameter Transformer", MyAssemblyPath, "Revit.GARRILOR.Updateparametermodifier");
+                PushButton ParameterTransformerButton = panel2020.AddItem(ParameterTransformerButtonData) as PushButton;
+                ParameterTransformerButton.ToolTip = "Export and import data to/from Excel. Advanced filtering of elements based on parameter or property values.  Modify parameter data of multiple families and categories simultaneously.";
+                ParameterTransformerButton.Image = LoadBitmap(Properties.Resources.ParameterTransformer16);
+                ParameterTransformerButton.LargeImage = LoadBitmap(Properties.Resources.ParameterTransformer32);
                 //Provide a url for the help target. This help target will get launched when the UI requests information about the ContextualHelp on this PButton.
 
                 string LongDescText = "Model Manager/Parameter Transformer Features:\n";
@@ -720,295 +720,292 @@ namespace Revit.GARRILOR
                 LongDescText += "\n     •  Purge categories or filtered selection out of a model";
                 LongDescText += "\n     •  Insert existing views onto existing sheets by specifying a sheet number in Excel";
                 LongDescText += "\n     •  Control alignment and view visual styles of all viewports using Excel";
-                KWF.LongDescription = LongDescText;
+                ParameterTransformerButton.LongDescription = LongDescText;
                 if ((RFToolsAvailable)) {
-                    KWF.SetContextualHelp(ContextHelpPath);
+                    ParameterTransformerButton.SetContextualHelp(ContextHelpPath);
                 }
             }
             if (ShowCreate3DViewsFromLevelsButton) {
-                PulldownButtonData RFF = new PulldownButtonData("3DViews", "3D Sections");
-                RFF.ToolTip = "Create custom 3D section boxes for coordination";
-                RFF.Image = LoadBitmap(Properties.Resources.SectionBox16);
-                RFF.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
+                PulldownButtonData Create3DViewsPulldownData = new PulldownButtonData("3DViews", "3D Sections");
+                Create3DViewsPulldownData.ToolTip = "Create custom 3D section boxes for coordination";
+                Create3DViewsPulldownData.Image = LoadBitmap(Properties.Resources.SectionBox16);
+                Create3DViewsPulldownData.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
                 if ((RFToolsAvailable)) {
-                    RFF.SetContextualHelp(ContextHelpPath);
+                    Create3DViewsPulldownData.SetContextualHelp(ContextHelpPath);
                 }
-                PulldownButton RWF = panel2020.AddItem(RFF) as PulldownButton;
+                PulldownButton Create3DViewsPulldown = panel2020.AddItem(Create3DViewsPulldownData) as PulldownButton;
                 // add items to the pulldown button
                 //--------------------------
-                PushButton RWBox = RWF.AddPushButton(new PushButtonData("3DBox", "Draw Box", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
-                RWBox.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
-                RWBox.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
-                RWBox.Image = LoadBitmap(Properties.Resources.SectionBox16);
+                PushButton DrawBoxButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("3DBox", "Draw Box", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
+                DrawBoxButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
+                DrawBoxButton.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
+                DrawBoxButton.Image = LoadBitmap(Properties.Resources.SectionBox16);
                 if ((RFToolsAvailable)) {
-                    RWBox.SetContextualHelp(ContextHelpPath);
+                    DrawBoxButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButton RWBoxShowCutPlane = RWF.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
-                RWBoxShowCutPlane.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
-                RWBoxShowCutPlane.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
-                RWBoxShowCutPlane.Image = LoadBitmap(Properties.Resources.SectionBox16);
+                PushButton DrawBoxShowCutPlaneButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
+                DrawBoxShowCutPlaneButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
+                DrawBoxShowCutPlaneButton.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
+                DrawBoxShowCutPlaneButton.Image = LoadBitmap(Properties.Resources.SectionBox16);
                 if ((RFToolsAvailable)) {
-                    RWBoxShowCutPlane.SetContextualHelp(ContextHelpPath);
+                    DrawBoxShowCutPlaneButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButton RWT = RWF.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
-                RWT.ToolTip = "Create a 3D Section Box around your selected items";
-                RWT.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
-                RWT.Image = LoadBitmap(Properties.Resources.SectionBox16);
+                PushButton SelectedItemsButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
+                SelectedItemsButton.ToolTip = "Create a 3D Section Box around your selected items";
+                SelectedItemsButton.LargeImage = LoadBitmap(Properties.Resources.SectionBox32);
+                SelectedItemsButton.Image = LoadBitmap(Properties.Resources.SectionBox16);
                 if ((RFToolsAvailable)) {
-                    RWT.SetContextualHelp(ContextHelpPath);
+                    SelectedItemsButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButton RWL = RWF.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
-                RWL.ToolTip = "Create a new 3D View for the current level";
-                RWL.LargeImage = LoadBitmap(Properties.Resources.FloorPlan3D32);
-                RWL.Image = LoadBitmap(Properties.Resources.FloorPlan3D16);
+                PushButton LevelOnlyButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
+                LevelOnlyButton.ToolTip = "Create a new 3D View for the current level";
+                LevelOnlyButton.LargeImage = LoadBitmap(Properties.Resources.FloorPlan3D32);
+                LevelOnlyButton.Image = LoadBitmap(Properties.Resources.FloorPlan3D16);
                 if ((RFToolsAvailable)) {
-                    RWL.SetContextualHelp(ContextHelpPath);
+                    LevelOnlyButton.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton RWC = RWF.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
-                RWC.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
-                RWC.LargeImage = LoadBitmap(Properties.Resources.CeilingSlice32);
-                RWC.Image = LoadBitmap(Properties.Resources.CeilingSlice16);
+                PushButton CeilingButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
+                CeilingButton.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
+                CeilingButton.LargeImage = LoadBitmap(Properties.Resources.CeilingSlice32);
+                CeilingButton.Image = LoadBitmap(Properties.Resources.CeilingSlice16);
                 if ((RFToolsAvailable)) {
-                    RWC.SetContextualHelp(ContextHelpPath);
+                    CeilingButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButton RWF2 = RWF.AddPushButton(new PushButtonData("3DLevels", "All Levels", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViews"));
-                RWF2.ToolTip = "Create a new 3D View for each level in the project";
-                RWF2.LargeImage = LoadBitmap(Properties.Resources.LevelSlice32);
-                RWF2.Image = LoadBitmap(Properties.Resources.LevelSlice16);
+                PushButton AllLevelsButton = Create3DViewsPulldown.AddPushButton(new PushButtonData("3DLevels", "All Levels", MyAssemblyPath, "Revit.GARRILOR.UpdateCreate3DViews"));
+                AllLevelsButton.ToolTip = "Create a new 3D View for each level in the project";
+                AllLevelsButton.LargeImage = LoadBitmap(Properties.Resources.LevelSlice32);
+                AllLevelsButton.Image = LoadBitmap(Properties.Resources.LevelSlice16);
                 if ((RFToolsAvailable)) {
-                    RWF2.SetContextualHelp(ContextHelpPath);
+                    AllLevelsButton.SetContextualHelp(ContextHelpPath);
                 }
             }
 
 
             if (ShowParameterSchedulerButton) {
-                PushButtonData ECV = new PushButtonData("ParamScheduler", "Parameter\nScheduler", MyAssemblyPath, "Revit.GARRILOR.UpdateFamilyParamScheduler");
-                ECV.Image = LoadBitmap(Properties.Resources.ParameterScheduler16);
-                ECV.LargeImage = LoadBitmap(Properties.Resources.ParameterScheduler32);
-                ECV.ToolTip = "Import, export, and transfer Shared Parameters between projects, families, and Shared Parameter Files.";
+                PushButtonData ParameterSchedulerButtonData = new PushButtonData("ParamScheduler", "Parameter\nScheduler", MyAssemblyPath, "Revit.GARRILOR.UpdateFamilyParamScheduler");
+                ParameterSchedulerButtonData.Image = LoadBitmap(Properties.Resources.ParameterScheduler16);
+                ParameterSchedulerButtonData.LargeImage = LoadBitmap(Properties.Resources.ParameterScheduler32);
+                ParameterSchedulerButtonData.ToolTip = "Import, export, and transfer Shared Parameters between projects, families, and Shared Parameter Files.";
                 if ((RFToolsAvailable)) {
-                    ECV.SetContextualHelp(ContextHelpPath);
+                    ParameterSchedulerButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton ORF = panel2020.AddItem(ECV) as PushButton;
+                panel2020.AddItem(ParameterSchedulerButtonData);
             }
 
 
             if (ShowProjectSetupButton) {
-                PushButtonData Mcvbv = new PushButtonData("ProjectSetup", "Project\nSetup", MyAssemblyPath, "Revit.GARRILOR.UpdateCreateViewsAndSheets");
-                Mcvbv.ToolTip = "Automate project setup including sheets and views from templates or Excel list.";
-                Mcvbv.Image = LoadBitmap(Properties.Resources.ProjectSetup16);
-                Mcvbv.LargeImage = LoadBitmap(Properties.Resources.ProjectSetup32);
+                PushButtonData ProjectSetupButtonData = new PushButtonData("ProjectSetup", "Project\nSetup", MyAssemblyPath, "Revit.GARRILOR.UpdateCreateViewsAndSheets");
+                ProjectSetupButtonData.ToolTip = "Automate project setup including sheets and views from templates or Excel list.";
+                ProjectSetupButtonData.Image = LoadBitmap(Properties.Resources.ProjectSetup16);
+                ProjectSetupButtonData.LargeImage = LoadBitmap(Properties.Resources.ProjectSetup32);
                 if ((RFToolsAvailable)) {
-                    Mcvbv.SetContextualHelp(ContextHelpPath);
+                    ProjectSetupButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton Mtrhdr = panel2020.AddItem(Mcvbv) as PushButton;
+                panel2020.AddItem(ProjectSetupButtonData);
             }
 
 
             if (ShowParamLinkerButton) {
-                PushButtonData NCvdbv = new PushButtonData("ParameterLinker", "Parameter\nLinker", MyAssemblyPath, "Revit.GARRILOR.UpdatePLinker");
-                NCvdbv.ToolTip = "Link parameter values and synchronize between elements including reading from those in linked models.  Link diagrams to floor plans, rooms to spaces, and more.";
-                NCvdbv.Image = LoadBitmap(Properties.Resources.Parameter_Linker16);
-                NCvdbv.LargeImage = LoadBitmap(Properties.Resources.Parameter_Linker32);
+                PushButtonData ParameterLinkerButtonData = new PushButtonData("ParameterLinker", "Parameter\nLinker", MyAssemblyPath, "Revit.GARRILOR.UpdatePLinker");
+                ParameterLinkerButtonData.ToolTip = "Link parameter values and synchronize between elements including reading from those in linked models.  Link diagrams to floor plans, rooms to spaces, and more.";
+                ParameterLinkerButtonData.Image = LoadBitmap(Properties.Resources.Parameter_Linker16);
+                ParameterLinkerButtonData.LargeImage = LoadBitmap(Properties.Resources.Parameter_Linker32);
                 if ((RFToolsAvailable)) {
-                    NCvdbv.SetContextualHelp(ContextHelpPath);
+                    ParameterLinkerButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton SRF = panel2020.AddItem(NCvdbv) as PushButton;
+                panel2020.AddItem(ParameterLinkerButtonData);
             }
 
 
             if (ShowDraftXLButton) {
-                PushButtonData Pdbv = new PushButtonData("DraftXL", "DraftXL", MyAssemblyPath, "Revit.GARRILOR.UpdateDXL");
-                Pdbv.ToolTip = "Convert Excel File to Revit Drafting View or CAD File";
-                Pdbv.Image = LoadBitmap(Properties.Resources.DraftXL16);
-                Pdbv.LargeImage = LoadBitmap(Properties.Resources.DraftXL32);
+                PushButtonData DraftXLButtonData = new PushButtonData("DraftXL", "DraftXL", MyAssemblyPath, "Revit.GARRILOR.UpdateDXL");
+                DraftXLButtonData.ToolTip = "Convert Excel File to Revit Drafting View or CAD File";
+                DraftXLButtonData.Image = LoadBitmap(Properties.Resources.DraftXL16);
+                DraftXLButtonData.LargeImage = LoadBitmap(Properties.Resources.DraftXL32);
                 if ((RFToolsAvailable)) {
-                    Pdbv.SetContextualHelp(ContextHelpPath);
+                    DraftXLButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton NRF = panel2020.AddItem(Pdbv) as PushButton;
+                panel2020.AddItem(DraftXLButtonData);
             }
 
             if (ShowElementTagButton) {
-                PushButtonData Etv = new PushButtonData("ElementTag", "Element\nTagger", MyAssemblyPath, "Revit.GARRILOR.UpdateElementTag");
-                Etv.ToolTip = "Tag all elements in multiple views and define preset tags with preset offsets.";
-                Etv.Image = LoadBitmap(Properties.Resources.ElementTagger16);
-                Etv.LargeImage = LoadBitmap(Properties.Resources.ElementTagger32);
+                PushButtonData ElementTagButtonData = new PushButtonData("ElementTag", "Element\nTagger", MyAssemblyPath, "Revit.GARRILOR.UpdateElementTag");
+                ElementTagButtonData.ToolTip = "Tag all elements in multiple views and define preset tags with preset offsets.";
+                ElementTagButtonData.Image = LoadBitmap(Properties.Resources.ElementTagger16);
+                ElementTagButtonData.LargeImage = LoadBitmap(Properties.Resources.ElementTagger32);
                 if ((RFToolsAvailable)) {
-                    Etv.SetContextualHelp(ContextHelpPath);
+                    ElementTagButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton ODD = panel2020.AddItem(Etv) as PushButton;
+                panel2020.AddItem(ElementTagButtonData);
             }
 
 
             if (ShowQuickClashButton) {
-                PushButtonData Ccvbv = new PushButtonData("QuickClash", "Display\nClashes", MyAssemblyPath, "Revit.GARRILOR.UpdateQuickClash");
-                Ccvbv.ToolTip = "Display clashes in sheets and views.  Generator a report of clashes in each sheet/view.";
-                Ccvbv.LargeImage = LoadBitmap(Properties.Resources.Clash32);
-                Ccvbv.Image = LoadBitmap(Properties.Resources.Clash16);
+                PushButtonData QuickClashButtonData = new PushButtonData("QuickClash", "Display\nClashes", MyAssemblyPath, "Revit.GARRILOR.UpdateQuickClash");
+                QuickClashButtonData.ToolTip = "Display clashes in sheets and views.  Generator a report of clashes in each sheet/view.";
+                QuickClashButtonData.LargeImage = LoadBitmap(Properties.Resources.Clash32);
+                QuickClashButtonData.Image = LoadBitmap(Properties.Resources.Clash16);
                 if ((RFToolsAvailable)) {
-                    Ccvbv.SetContextualHelp(ContextHelpPath);
+                    QuickClashButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton GRF = panel2020.AddItem(Ccvbv) as PushButton;
+                panel2020.AddItem(QuickClashButtonData);
             }
 
             if (ShowProjectFolderButton) {
-                PushButtonData Fcvbv = new PushButtonData("OpenProjectFolder", "Project\nFolder", MyAssemblyPath, "Revit.GARRILOR.UpdateOpenProjectFolder");
-                Fcvbv.ToolTip = "Open Project Folder";
-                Fcvbv.Image = LoadBitmap(Properties.Resources.folder16);
-                Fcvbv.LargeImage = LoadBitmap(Properties.Resources.folder32);
+                PushButtonData ProjectFolderButtonData = new PushButtonData("OpenProjectFolder", "Project\nFolder", MyAssemblyPath, "Revit.GARRILOR.UpdateOpenProjectFolder");
+                ProjectFolderButtonData.ToolTip = "Open Project Folder";
+                ProjectFolderButtonData.Image = LoadBitmap(Properties.Resources.folder16);
+                ProjectFolderButtonData.LargeImage = LoadBitmap(Properties.Resources.folder32);
                 if ((RFToolsAvailable)) {
-                    Fcvbv.SetContextualHelp(ContextHelpPath);
+                    ProjectFolderButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton PRF = panel2020.AddItem(Fcvbv) as PushButton;
+                panel2020.AddItem(ProjectFolderButtonData);
             }
 
 
             if (ShowGenerateRVTNWCButton) {
-                PushButtonData Gcvbv = new PushButtonData("ExportRVTNWC", "RVT/NWC\nExport", MyAssemblyPath, "Revit.GARRILOR.UpdateModelExport");
-                Gcvbv.ToolTip = "Export model and/or links to a backup folder.  Works with BIM360 projects.";
-                Gcvbv.Image = LoadBitmap(Properties.Resources.RvtExport16);
-                Gcvbv.LargeImage = LoadBitmap(Properties.Resources.RvtExport32);
+                PushButtonData ExportRVTNWCButtonData = new PushButtonData("ExportRVTNWC", "RVT/NWC\nExport", MyAssemblyPath, "Revit.GARRILOR.UpdateModelExport");
+                ExportRVTNWCButtonData.ToolTip = "Export model and/or links to a backup folder.  Works with BIM360 projects.";
+                ExportRVTNWCButtonData.Image = LoadBitmap(Properties.Resources.RvtExport16);
+                ExportRVTNWCButtonData.LargeImage = LoadBitmap(Properties.Resources.RvtExport32);
                 if ((RFToolsAvailable)) {
-                    Gcvbv.SetContextualHelp(ContextHelpPath);
+                    ExportRVTNWCButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton TRF = panel2020.AddItem(Gcvbv) as PushButton;
+                panel2020.AddItem(ExportRVTNWCButtonData);
             }
 
             if (ShowRFAutomatorButton) {
-                PushButtonData Gcvbv = new PushButtonData("RFAutomator", "RF\nAutomator", MyAssemblyPath, "Revit.GARRILOR.UpdateRunRFAutomator");
-                Gcvbv.ToolTip = "Schedule automation tasks to run at a set time or on a recurring schedule.";  
-                Gcvbv.Image = LoadBitmap(Properties.Resources.RFAutomator16);
-                Gcvbv.LargeImage = LoadBitmap(Properties.Resources.RFAutomator32);
+                PushButtonData RFAutomatorButtonData = new PushButtonData("RFAutomator", "RF\nAutomator", MyAssemblyPath, "Revit.GARRILOR.UpdateRunRFAutomator");
+                RFAutomatorButtonData.ToolTip = "Schedule automation tasks to run at a set time or on a recurring schedule.";  
+                RFAutomatorButtonData.Image = LoadBitmap(Properties.Resources.RFAutomator16);
+                RFAutomatorButtonData.LargeImage = LoadBitmap(Properties.Resources.RFAutomator32);
                 if ((RFToolsAvailable)) {
-                    Gcvbv.SetContextualHelp(ContextHelpPath);
+                    RFAutomatorButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton TRF = panel2020.AddItem(Gcvbv) as PushButton;
+                panel2020.AddItem(RFAutomatorButtonData);
             }
 
             if (ShowCSRunnerButton) {
-                PushButtonData Dcv = new PushButtonData("RunCS", "Run  C#\nCode", MyAssemblyPath, "Revit.GARRILOR.UpdateCSRunner");
-                Dcv.ToolTip = "Load and run your own C# code.  Example code is provided to edit and learn from.";
-                Dcv.Image = LoadBitmap(Properties.Resources.CSLogo16);
-                Dcv.LargeImage = LoadBitmap(Properties.Resources.CSLogo32);
+                PushButtonData CSRunnerButtonData = new PushButtonData("RunCS", "Run  C#\nCode", MyAssemblyPath, "Revit.GARRILOR.UpdateCSRunner");
+                CSRunnerButtonData.ToolTip = "Load and run your own C# code.  Example code is provided to edit and learn from.";
+                CSRunnerButtonData.Image = LoadBitmap(Properties.Resources.CSLogo16);
+                CSRunnerButtonData.LargeImage = LoadBitmap(Properties.Resources.CSLogo32);
                 if ((RFToolsAvailable)) {
-                    Dcv.SetContextualHelp(ContextHelpPath);
+                    CSRunnerButtonData.SetContextualHelp(ContextHelpPath);
                 }
-                PushButton SRF = panel2020.AddItem(Dcv) as PushButton;
+                panel2020.AddItem(CSRunnerButtonData);
             }
 
             if (ShowRayCastButton | ShowZoomSelectionButton | ShowCADLinkButton) {
-                PulldownButtonData IQ = new PulldownButtonData("RayCastTools", "Ray Cast Tools");
-                IQ.ToolTip = "Cast vector rays to find closest geometry for moving or hosting.";
-                IQ.Image = LoadBitmap(Properties.Resources.RaytraceCreator16);
-                IQ.LargeImage = LoadBitmap(Properties.Resources.RaytraceCreator32);
+                PulldownButtonData RayCastPulldownData = new PulldownButtonData("RayCastTools", "Ray Cast Tools");
+                RayCastPulldownData.ToolTip = "Cast vector rays to find closest geometry for moving or hosting.";
+                RayCastPulldownData.Image = LoadBitmap(Properties.Resources.RaytraceCreator16);
+                RayCastPulldownData.LargeImage = LoadBitmap(Properties.Resources.RaytraceCreator32);
                 if ((RFToolsAvailable)) {
-                    IQ.SetContextualHelp(ContextHelpPath);
+                    RayCastPulldownData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButtonData FI = new PushButtonData("ZoomSelection", "Zoom Selection", MyAssemblyPath, "Revit.GARRILOR.UpdateShowSelection");
-                FI.ToolTip = "Zoom to fit around current selected elements";
-                FI.Image = LoadBitmap(Properties.Resources.magnify16);
-                FI.LargeImage = LoadBitmap(Properties.Resources.magnify32);
+                PushButtonData ZoomSelectionButtonData = new PushButtonData("ZoomSelection", "Zoom Selection", MyAssemblyPath, "Revit.GARRILOR.UpdateShowSelection");
+                ZoomSelectionButtonData.ToolTip = "Zoom to fit around current selected elements";
+                ZoomSelectionButtonData.Image = LoadBitmap(Properties.Resources.magnify16);
+                ZoomSelectionButtonData.LargeImage = LoadBitmap(Properties.Resources.magnify32);
                 if ((RFToolsAvailable)) {
-                    FI.SetContextualHelp(ContextHelpPath);
+                    ZoomSelectionButtonData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PulldownButtonData CIiQ = new PulldownButtonData("CADLinkTools", "CAD Link Tools");
-                CIiQ.ToolTip = "Reload or Open a CAD Link for Editing.";
-                CIiQ.Image = LoadBitmap(Properties.Resources.LinkCAD16);
-                CIiQ.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
+                PulldownButtonData CADLinkPulldownData = new PulldownButtonData("CADLinkTools", "CAD Link Tools");
+                CADLinkPulldownData.ToolTip = "Reload or Open a CAD Link for Editing.";
+                CADLinkPulldownData.Image = LoadBitmap(Properties.Resources.LinkCAD16);
+                CADLinkPulldownData.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
                 if ((RFToolsAvailable)) {
-                    CIiQ.SetContextualHelp(ContextHelpPath);
+                    CADLinkPulldownData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PulldownButton STNLRF = null;
-                PulldownButton NTRF = null;
+                PulldownButton RayCastPulldown = null;
+                PulldownButton CADLinkPulldown = null;
                 if (ShowRayCastButton & ShowZoomSelectionButton & ShowCADLinkButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(IQ, FI, CIiQ);
+                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(RayCastPulldownData, ZoomSelectionButtonData, CADLinkPulldownData);
 
-                    STNLRF = RaytraceButtonGroup[0] as PulldownButton;
-                    var ZoomHomeButtonGroup_Button = RaytraceButtonGroup[1] as PushButton;
-                    NTRF = RaytraceButtonGroup[2] as PulldownButton;
+                    RayCastPulldown = RaytraceButtonGroup[0] as PulldownButton;
+                    CADLinkPulldown = RaytraceButtonGroup[2] as PulldownButton;
 
                 } else if ((ShowRayCastButton & ShowZoomSelectionButton != false) && !ShowCADLinkButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(IQ, FI);
+                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(RayCastPulldownData, ZoomSelectionButtonData);
 
-                    STNLRF = RaytraceButtonGroup[0] as PulldownButton;
-                    var ZoomHomeButtonGroup_Button = RaytraceButtonGroup[1] as PushButton;
+                    RayCastPulldown = RaytraceButtonGroup[0] as PulldownButton;
                 } else if (ShowRayCastButton & !ShowZoomSelectionButton & !ShowCADLinkButton) {
-                    STNLRF = panel2020.AddItem(IQ) as PulldownButton;
+                    RayCastPulldown = panel2020.AddItem(RayCastPulldownData) as PulldownButton;
                 } else if ((ShowRayCastButton & !ShowZoomSelectionButton) && ShowCADLinkButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(IQ, CIiQ);
-                    STNLRF = RaytraceButtonGroup[0] as PulldownButton;
-                    NTRF = RaytraceButtonGroup[1] as PulldownButton;
+                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(RayCastPulldownData, CADLinkPulldownData);
+                    RayCastPulldown = RaytraceButtonGroup[0] as PulldownButton;
+                    CADLinkPulldown = RaytraceButtonGroup[1] as PulldownButton;
                 } else if ((!ShowRayCastButton && ShowZoomSelectionButton != false) && ShowCADLinkButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(FI, CIiQ);
-                    var ZoomHomeButtonGroup_Button = RaytraceButtonGroup[0] as PushButton;
-                    NTRF = RaytraceButtonGroup[1] as PulldownButton;
+                    IList<Autodesk.Revit.UI.RibbonItem> RaytraceButtonGroup = panel2020.AddStackedItems(ZoomSelectionButtonData, CADLinkPulldownData);
+                    CADLinkPulldown = RaytraceButtonGroup[1] as PulldownButton;
                 } else if (!ShowRayCastButton && ShowZoomSelectionButton != false && !ShowCADLinkButton) {
-                    PushButton WTRRT = panel2020.AddItem(FI) as PushButton;
+                    panel2020.AddItem(ZoomSelectionButtonData);
                 } else if (!ShowRayCastButton & !ShowZoomSelectionButton & ShowCADLinkButton) {
-                    NTRF = panel2020.AddItem(CIiQ) as PulldownButton;
+                    CADLinkPulldown = panel2020.AddItem(CADLinkPulldownData) as PulldownButton;
                 }
 
 
                 if ((ShowCADLinkButton)) {
-                    PushButtonData DOT = new PushButtonData("OpenCADLink", "Open CAD Link", MyAssemblyPath, "Revit.GARRILOR.UpdateOpenSelectedLink");
-                    DOT.ToolTip = "Open selected linked CAD file for editing.";
-                    DOT.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
-                    DOT.Image = LoadBitmap(Properties.Resources.LinkCAD16);
+                    PushButtonData OpenCADLinkButtonData = new PushButtonData("OpenCADLink", "Open CAD Link", MyAssemblyPath, "Revit.GARRILOR.UpdateOpenSelectedLink");
+                    OpenCADLinkButtonData.ToolTip = "Open selected linked CAD file for editing.";
+                    OpenCADLinkButtonData.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
+                    OpenCADLinkButtonData.Image = LoadBitmap(Properties.Resources.LinkCAD16);
                     if ((RFToolsAvailable)) {
-                        DOT.SetContextualHelp(ContextHelpPath);
+                        OpenCADLinkButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton WNTF5 = NTRF.AddPushButton(DOT);
-                    PushButtonData TKNT = new PushButtonData("ReloadCADLink", "Reload CAD Link", MyAssemblyPath, "Revit.GARRILOR.UpdateReloadCADLink");
-                    TKNT.ToolTip = "Reload selected CAD link.";
-                    TKNT.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
-                    TKNT.Image = LoadBitmap(Properties.Resources.LinkCAD16);
+                    CADLinkPulldown.AddPushButton(OpenCADLinkButtonData);
+                    PushButtonData ReloadCADLinkButtonData = new PushButtonData("ReloadCADLink", "Reload CAD Link", MyAssemblyPath, "Revit.GARRILOR.UpdateReloadCADLink");
+                    ReloadCADLinkButtonData.ToolTip = "Reload selected CAD link.";
+                    ReloadCADLinkButtonData.LargeImage = LoadBitmap(Properties.Resources.LinkCAD32);
+                    ReloadCADLinkButtonData.Image = LoadBitmap(Properties.Resources.LinkCAD16);
                     if ((RFToolsAvailable)) {
-                        TKNT.SetContextualHelp(ContextHelpPath);
+                        ReloadCADLinkButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton UNFG2 = NTRF.AddPushButton(TKNT);
+                    CADLinkPulldown.AddPushButton(ReloadCADLinkButtonData);
                 }
 
 
                 if ((ShowRayCastButton)) {
-                    PushButtonData UGW = new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveDown");
-                    UGW.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                    UGW.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveDown32red);
-                    UGW.Image = LoadBitmap(Properties.Resources.RaytraceMoveDown16red);
+                    PushButtonData RayCastMoveDownButtonData = new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveDown");
+                    RayCastMoveDownButtonData.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                    RayCastMoveDownButtonData.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveDown32red);
+                    RayCastMoveDownButtonData.Image = LoadBitmap(Properties.Resources.RaytraceMoveDown16red);
                     if ((RFToolsAvailable)) {
-                        UGW.SetContextualHelp(ContextHelpPath);
+                        RayCastMoveDownButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton GRF2 = STNLRF.AddPushButton(UGW);
-                    PushButtonData ETM = new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveUp");
-                    ETM.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                    ETM.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveUp32red);
-                    ETM.Image = LoadBitmap(Properties.Resources.RaytraceMoveUp16red);
+                    RayCastPulldown.AddPushButton(RayCastMoveDownButtonData);
+                    PushButtonData RayCastMoveUpButtonData = new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveUp");
+                    RayCastMoveUpButtonData.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                    RayCastMoveUpButtonData.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveUp32red);
+                    RayCastMoveUpButtonData.Image = LoadBitmap(Properties.Resources.RaytraceMoveUp16red);
                     if ((RFToolsAvailable)) {
-                        ETM.SetContextualHelp(ContextHelpPath);
+                        RayCastMoveUpButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton DRF = STNLRF.AddPushButton(ETM);
-                    PushButtonData TJF = new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall");
-                    TJF.ToolTip = "Move element to nearest wall.";
-                    TJF.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveLeftRight32);
-                    TJF.Image = LoadBitmap(Properties.Resources.RaytraceMoveLeftRight16);
+                    RayCastPulldown.AddPushButton(RayCastMoveUpButtonData);
+                    PushButtonData RayCastMoveToClosestWallButtonData = new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall");
+                    RayCastMoveToClosestWallButtonData.ToolTip = "Move element to nearest wall.";
+                    RayCastMoveToClosestWallButtonData.LargeImage = LoadBitmap(Properties.Resources.RaytraceMoveLeftRight32);
+                    RayCastMoveToClosestWallButtonData.Image = LoadBitmap(Properties.Resources.RaytraceMoveLeftRight16);
                     if ((RFToolsAvailable)) {
-                        TJF.SetContextualHelp(ContextHelpPath);
+                        RayCastMoveToClosestWallButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton VRF = STNLRF.AddPushButton(TJF);
-                    PushButtonData RUT = new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceCopyWindows");
-                    RUT.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
-                    RUT.LargeImage = LoadBitmap(Properties.Resources.CopyWindows32);
-                    RUT.Image = LoadBitmap(Properties.Resources.CopyWindows16);
+                    RayCastPulldown.AddPushButton(RayCastMoveToClosestWallButtonData);
+                    PushButtonData RayCastCopyWindowsButtonData = new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", MyAssemblyPath, "Revit.GARRILOR.UpdateRaytraceCopyWindows");
+                    RayCastCopyWindowsButtonData.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
+                    RayCastCopyWindowsButtonData.LargeImage = LoadBitmap(Properties.Resources.CopyWindows32);
+                    RayCastCopyWindowsButtonData.Image = LoadBitmap(Properties.Resources.CopyWindows16);
                     if ((RFToolsAvailable)) {
-                        RUT.SetContextualHelp(ContextHelpPath);
+                        RayCastCopyWindowsButtonData.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton WRF = STNLRF.AddPushButton(RUT);
+                    RayCastPulldown.AddPushButton(RayCastCopyWindowsButtonData);
                 }
             }
 
@@ -1021,78 +1018,78 @@ namespace Revit.GARRILOR
 
 
             if (ShowCircuitingButton | ShowFreeMoveButton | ShowSpaceAndZoneToolsButton) {
-                PulldownButtonData FIQSG = new PulldownButtonData("Circuiting", "Circuiting");
-                FIQSG.ToolTip = "Circuiting Tools";
-                FIQSG.Image = LoadBitmap(Properties.Resources.CktMove16);
-                FIQSG.LargeImage = LoadBitmap(Properties.Resources.CktMove32);
+                PulldownButtonData CircuitingPulldownData = new PulldownButtonData("Circuiting", "Circuiting");
+                CircuitingPulldownData.ToolTip = "Circuiting Tools";
+                CircuitingPulldownData.Image = LoadBitmap(Properties.Resources.CktMove16);
+                CircuitingPulldownData.LargeImage = LoadBitmap(Properties.Resources.CktMove32);
                 if ((RFToolsAvailable)) {
-                    FIQSG.SetContextualHelp(ContextHelpPath);
+                    CircuitingPulldownData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButtonData ERG = new PushButtonData("FreeMove", "Free Move", MyAssemblyPath, "Revit.GARRILOR.UpdateFreeMove");
-                ERG.ToolTip = ("Move elements freely without losing circuit information.  NOTE: Certain constraints set within the family editor may prevent some types of elements from being moved away from their host.");
-                ERG.Image = LoadBitmap(Properties.Resources.move16);
-                ERG.LargeImage = LoadBitmap(Properties.Resources.move32);
+                PushButtonData FreeMoveButtonData = new PushButtonData("FreeMove", "Free Move", MyAssemblyPath, "Revit.GARRILOR.UpdateFreeMove");
+                FreeMoveButtonData.ToolTip = ("Move elements freely without losing circuit information.  NOTE: Certain constraints set within the family editor may prevent some types of elements from being moved away from their host.");
+                FreeMoveButtonData.Image = LoadBitmap(Properties.Resources.move16);
+                FreeMoveButtonData.LargeImage = LoadBitmap(Properties.Resources.move32);
                 if ((RFToolsAvailable)) {
-                    ERG.SetContextualHelp(ContextHelpPath);
+                    FreeMoveButtonData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButtonData ITIG = new PushButtonData("SpaceAndZoneTools", "Space And Zone Tools", MyAssemblyPath, "Revit.GARRILOR.UpdateSpaceAndZoneTools");
-                ITIG.Image = LoadBitmap(Properties.Resources.RFLogo16);
-                ITIG.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
-                ITIG.ToolTip = "Tools for creating and naming spaces and zones.";
+                PushButtonData SpaceAndZoneToolsButtonData = new PushButtonData("SpaceAndZoneTools", "Space And Zone Tools", MyAssemblyPath, "Revit.GARRILOR.UpdateSpaceAndZoneTools");
+                SpaceAndZoneToolsButtonData.Image = LoadBitmap(Properties.Resources.RFLogo16);
+                SpaceAndZoneToolsButtonData.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
+                SpaceAndZoneToolsButtonData.ToolTip = "Tools for creating and naming spaces and zones.";
                 if ((RFToolsAvailable)) {
-                    ITIG.SetContextualHelp(ContextHelpPath);
+                    SpaceAndZoneToolsButtonData.SetContextualHelp(ContextHelpPath);
                 }
 
-                PulldownButton PPRF = null;
+                PulldownButton CircuitingPulldown = null;
                 if ((ShowCircuitingButton & ShowFreeMoveButton & ShowSpaceAndZoneToolsButton)) {
-                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(FIQSG, ERG, ITIG);
-                    PPRF = CktButtonGroup[0] as PulldownButton;
+                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(CircuitingPulldownData, FreeMoveButtonData, SpaceAndZoneToolsButtonData);
+                    CircuitingPulldown = CktButtonGroup[0] as PulldownButton;
                 } else if (ShowCircuitingButton && ShowFreeMoveButton != false && !ShowSpaceAndZoneToolsButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(FIQSG, ERG);
-                    PPRF = CktButtonGroup[0] as PulldownButton;
+                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(CircuitingPulldownData, FreeMoveButtonData);
+                    CircuitingPulldown = CktButtonGroup[0] as PulldownButton;
                 } else if (ShowCircuitingButton & !ShowFreeMoveButton & !ShowSpaceAndZoneToolsButton) {
-                    PPRF = panelcktR.AddItem(FIQSG) as PulldownButton;
+                    CircuitingPulldown = panelcktR.AddItem(CircuitingPulldownData) as PulldownButton;
                 } else if ((ShowCircuitingButton & !ShowFreeMoveButton) && ShowSpaceAndZoneToolsButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(FIQSG, ITIG);
-                    PPRF = CktButtonGroup[0] as PulldownButton;
+                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(CircuitingPulldownData, SpaceAndZoneToolsButtonData);
+                    CircuitingPulldown = CktButtonGroup[0] as PulldownButton;
                 } else if ((!ShowCircuitingButton && ShowFreeMoveButton != false) && ShowSpaceAndZoneToolsButton) {
-                    IList<Autodesk.Revit.UI.RibbonItem> CktButtonGroup = panelcktR.AddStackedItems(ERG, ITIG);
+                    panelcktR.AddStackedItems(FreeMoveButtonData, SpaceAndZoneToolsButtonData);
                 } else if (!ShowCircuitingButton && ShowFreeMoveButton != false && !ShowSpaceAndZoneToolsButton) {
-                    PushButton VSF = panelcktR.AddItem(ERG) as PushButton;
+                    panelcktR.AddItem(FreeMoveButtonData);
                 } else if (!ShowCircuitingButton && !ShowFreeMoveButton && ShowSpaceAndZoneToolsButton) {
-                    PushButton ZQF = panelcktR.AddItem(ITIG) as PushButton;
+                    panelcktR.AddItem(SpaceAndZoneToolsButtonData);
                 }
 
                 if ((ShowCircuitingButton)) {
-                    PushButton YRF = PPRF.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", MyAssemblyPath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
-                    YRF.ToolTip = "Remove selected elements from circuits";
-                    YRF.Image = LoadBitmap(Properties.Resources.Disconnect16);
-                    YRF.LargeImage = LoadBitmap(Properties.Resources.Disconnect32);
+                    PushButton RemoveFromCktButton = CircuitingPulldown.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", MyAssemblyPath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
+                    RemoveFromCktButton.ToolTip = "Remove selected elements from circuits";
+                    RemoveFromCktButton.Image = LoadBitmap(Properties.Resources.Disconnect16);
+                    RemoveFromCktButton.LargeImage = LoadBitmap(Properties.Resources.Disconnect32);
                     if ((RFToolsAvailable)) {
-                        YRF.SetContextualHelp(ContextHelpPath);
+                        RemoveFromCktButton.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton ISRF = PPRF.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", MyAssemblyPath, "Revit.GARRILOR.UpdateMergeCkts"));
-                    ISRF.ToolTip = "Merge selected circuits or move all circuits to a new panel";
-                    ISRF.Image = LoadBitmap(Properties.Resources.CktMove16);
-                    ISRF.LargeImage = LoadBitmap(Properties.Resources.CktMove32);
+                    PushButton MergeCktsButton = CircuitingPulldown.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", MyAssemblyPath, "Revit.GARRILOR.UpdateMergeCkts"));
+                    MergeCktsButton.ToolTip = "Merge selected circuits or move all circuits to a new panel";
+                    MergeCktsButton.Image = LoadBitmap(Properties.Resources.CktMove16);
+                    MergeCktsButton.LargeImage = LoadBitmap(Properties.Resources.CktMove32);
                     if ((RFToolsAvailable)) {
-                        ISRF.SetContextualHelp(ContextHelpPath);
+                        MergeCktsButton.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton YVG = PPRF.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", MyAssemblyPath, "Revit.GARRILOR.UpdateCktNameAndRating"));
-                    YVG.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
-                    YVG.Image = LoadBitmap(Properties.Resources.RFLogo16);
-                    YVG.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
+                    PushButton CktNameAndRatingButton = CircuitingPulldown.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", MyAssemblyPath, "Revit.GARRILOR.UpdateCktNameAndRating"));
+                    CktNameAndRatingButton.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
+                    CktNameAndRatingButton.Image = LoadBitmap(Properties.Resources.RFLogo16);
+                    CktNameAndRatingButton.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
                     if ((RFToolsAvailable)) {
-                        YVG.SetContextualHelp(ContextHelpPath);
+                        CktNameAndRatingButton.SetContextualHelp(ContextHelpPath);
                     }
-                    PushButton JWF = PPRF.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", MyAssemblyPath, "Revit.GARRILOR.UpdateHomeRunCreator"));
-                    JWF.ToolTip = "Create a home run for each circuit in the view.";
-                    JWF.Image = LoadBitmap(Properties.Resources.HomeRunCreate16);
-                    JWF.LargeImage = LoadBitmap(Properties.Resources.HomeRunCreate32);
+                    PushButton HomeRunButton = CircuitingPulldown.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", MyAssemblyPath, "Revit.GARRILOR.UpdateHomeRunCreator"));
+                    HomeRunButton.ToolTip = "Create a home run for each circuit in the view.";
+                    HomeRunButton.Image = LoadBitmap(Properties.Resources.HomeRunCreate16);
+                    HomeRunButton.LargeImage = LoadBitmap(Properties.Resources.HomeRunCreate32);
                     if ((RFToolsAvailable)) {
-                        JWF.SetContextualHelp(ContextHelpPath);
+                        HomeRunButton.SetContextualHelp(ContextHelpPath);
                     }
                 }
             }
@@ -1101,50 +1098,50 @@ namespace Revit.GARRILOR
             //Create Settings Panel
             if ((RFToolsAvailable)) {
                 string RFSettingsPanel = "Settings";
-                Autodesk.Revit.UI.RibbonPanel TJV = application.CreateRibbonPanel(RFToolbarName, RFSettingsPanel);
+                Autodesk.Revit.UI.RibbonPanel SettingsRibbonPanel = application.CreateRibbonPanel(RFToolbarName, RFSettingsPanel);
 
                 if ((ShowGetUpdatesButton)) {
-                    PushButtonData SCR = new PushButtonData("Updates", "Get Updates", this.GetType().Assembly.Location, "Revit.GARRILOR.ManualUpdatesCheck");
-                    PushButton WCR = TJV.AddItem(SCR) as PushButton;
-                    WCR.ToolTip = "Check for updates.";
-                    WCR.LargeImage = LoadBitmap(Properties.Resources.RF_Download32);
-                    WCR.Image = LoadBitmap(Properties.Resources.RF_Download16);
-                    WCR.SetContextualHelp(ContextHelpPath);
+                    PushButtonData GetUpdatesButtonData = new PushButtonData("Updates", "Get Updates", this.GetType().Assembly.Location, "Revit.GARRILOR.ManualUpdatesCheck");
+                    PushButton GetUpdatesButton = SettingsRibbonPanel.AddItem(GetUpdatesButtonData) as PushButton;
+                    GetUpdatesButton.ToolTip = "Check for updates.";
+                    GetUpdatesButton.LargeImage = LoadBitmap(Properties.Resources.RF_Download32);
+                    GetUpdatesButton.Image = LoadBitmap(Properties.Resources.RF_Download16);
+                    GetUpdatesButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButtonData DTR = new PushButtonData("Customize", "Customize\nToolbar", MyAssemblyPath, "Revit.GARRILOR.ConfigureToolbar");
-                PushButton XCR = TJV.AddItem(DTR) as PushButton;
-                XCR.ToolTip = "Show/Hide Tools and Buttons.";
-                XCR.LargeImage = LoadBitmap(Properties.Resources.Survey32);
-                XCR.Image = LoadBitmap(Properties.Resources.Survey16);
-                XCR.SetContextualHelp(ContextHelpPath);
+                PushButtonData CustomizeButtonData = new PushButtonData("Customize", "Customize\nToolbar", MyAssemblyPath, "Revit.GARRILOR.ConfigureToolbar");
+                PushButton CustomizeButton = SettingsRibbonPanel.AddItem(CustomizeButtonData) as PushButton;
+                CustomizeButton.ToolTip = "Show/Hide Tools and Buttons.";
+                CustomizeButton.LargeImage = LoadBitmap(Properties.Resources.Survey32);
+                CustomizeButton.Image = LoadBitmap(Properties.Resources.Survey16);
+                CustomizeButton.SetContextualHelp(ContextHelpPath);
 
                 if ((ShowLicensingButton)) {
-                    PushButtonData KFF = new PushButtonData("License", "Licensing/\nActivation", MyAssemblyPath, "Revit.GARRILOR.UpdateLicenseInfo");
-                    PushButton KWF = TJV.AddItem(KFF) as PushButton;
-                    KWF.ToolTip = "View or activate your license information."; 
-                    KWF.LargeImage = LoadBitmap(Properties.Resources.key32);
-                    KWF.Image = LoadBitmap(Properties.Resources.key16);
-                    KWF.SetContextualHelp(ContextHelpPath);
+                    PushButtonData LicenseButtonData = new PushButtonData("License", "Licensing/\nActivation", MyAssemblyPath, "Revit.GARRILOR.UpdateLicenseInfo");
+                    PushButton LicenseButton = SettingsRibbonPanel.AddItem(LicenseButtonData) as PushButton;
+                    LicenseButton.ToolTip = "View or activate your license information."; 
+                    LicenseButton.LargeImage = LoadBitmap(Properties.Resources.key32);
+                    LicenseButton.Image = LoadBitmap(Properties.Resources.key16);
+                    LicenseButton.SetContextualHelp(ContextHelpPath);
                 }
 
-                PushButtonData filterPData = new PushButtonData("Documentation", "Documentation", this.GetType().Assembly.Location, "Revit.GARRILOR.DocumentationOpen");
-                PushButton APBC = TJV.AddItem(filterPData) as PushButton;
-                APBC.ToolTip = "Show/Hide Tools and Buttons.";
-                APBC.LargeImage = LoadBitmap(Properties.Resources.book32);
-                APBC.Image = LoadBitmap(Properties.Resources.RFLogo16);
-                APBC.SetContextualHelp(ContextHelpPath);
+                PushButtonData DocumentationButtonData = new PushButtonData("Documentation", "Documentation", this.GetType().Assembly.Location, "Revit.GARRILOR.DocumentationOpen");
+                PushButton DocumentationButton = SettingsRibbonPanel.AddItem(DocumentationButtonData) as PushButton;
+                DocumentationButton.ToolTip = "Show/Hide Tools and Buttons.";
+                DocumentationButton.LargeImage = LoadBitmap(Properties.Resources.book32);
+                DocumentationButton.Image = LoadBitmap(Properties.Resources.RFLogo16);
+                DocumentationButton.SetContextualHelp(ContextHelpPath);
 
                 if ((System.Environment.UserDomainName.ToUpper().Contains("EXAMPLECORP")))
                 {
                     if (System.Environment.UserName == "devuser")
                     {
-                        PushButtonData BREWH = new PushButtonData("TestButton", "Test\nButton", MyAssemblyPath, "Revit.GARRILOR.UpdateOtherTool2");
-                        PushButton TYW = TJV.AddItem(BREWH) as PushButton;
-                        TYW.ToolTip = "Caution: Only press if you know what you are doing.";
-                        TYW.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
-                        TYW.Image = LoadBitmap(Properties.Resources.RFLogo16);
-                        TYW.SetContextualHelp(ContextHelpPath);
+                        PushButtonData TestButtonData = new PushButtonData("TestButton", "Test\nButton", MyAssemblyPath, "Revit.GARRILOR.UpdateOtherTool2");
+                        PushButton TestButton = SettingsRibbonPanel.AddItem(TestButtonData) as PushButton;
+                        TestButton.ToolTip = "Caution: Only press if you know what you are doing.";
+                        TestButton.LargeImage = LoadBitmap(Properties.Resources.RFLogo32);
+                        TestButton.Image = LoadBitmap(Properties.Resources.RFLogo16);
+                        TestButton.SetContextualHelp(ContextHelpPath);
                     }
                 }
             }
