@@ -1,8 +1,9 @@
 Imports System.IO
 
 ''' <summary>
-''' The INI routines of FileRoutines, and the comparison of the versions they read. Both the bridge (2020Bridge.dll) and the web updater, which
-''' runs alone, compile this file; in each it joins the module under that part's root namespace.
+''' The INI routines of FileRoutines, and the comparison of the versions they read. Both the bridge
+''' (2020Bridge.dll) and the web updater, which runs alone, compile this file; in each it joins the
+''' module under that part's root namespace.
 ''' </summary>
 Partial Public Module FileRoutines
     ''' <summary>

@@ -66,13 +66,13 @@ Class MainWindow
         For Each item In MainViewport3D.Children
             If item.[GetType]() Is GetType(ModelVisual3D) Then
 
-                Dim mylink As ModelVisual3D = DirectCast(item, ModelVisual3D)
+                Dim ModelVisual As ModelVisual3D = DirectCast(item, ModelVisual3D)
 
                 AngleRotationX.Axis = New Vector3D(0, 1, 0)
 
                 Dim aRotationX As New RotateTransform3D
                 aRotationX.Rotation = AngleRotationX
-                mylink.Transform = aRotationX
+                ModelVisual.Transform = aRotationX
 
                 Dim myDoubleAnimationX As New DoubleAnimation
                 myDoubleAnimationX.From = AngleRotationX.Angle + 360
@@ -275,11 +275,11 @@ StartUpdate:
                         End If
                     End Try
 
-                    Dim FomGraph As Short
+                    Dim FormGraph As Short
                     Try
-                        FomGraph = FreeFile()
-                        FileOpen(FomGraph, DownloadPath & "2020FormGraph.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
-                        FileClose(FomGraph)
+                        FormGraph = FreeFile()
+                        FileOpen(FormGraph, DownloadPath & "2020FormGraph.dll", OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
+                        FileClose(FormGraph)
                     Catch ex As Exception
                         If TypeOf ex Is UnauthorizedAccessException Then
                             PerUserPermissionError = True

@@ -51,7 +51,6 @@ namespace Revit.GARRILOR
                     }
                 }
 
-                string RevitRibbonPath = typeof(GARRILORRibbon).Assembly.Location.Replace(VersionYear + "Ribbon.dll", VersionYear + "Ribbon.dll");
                 bool FtpMode = false;
                 ProcessStartInfo info = new ProcessStartInfo();
                 info.UseShellExecute = true;
@@ -59,13 +58,13 @@ namespace Revit.GARRILOR
                 if (FtpMode == false) {
                     try {
                         System.Diagnostics.Process.Start(info);
-                    } catch (Exception EXggg) {
+                    } catch (Exception EX1) {
                         info.Verb = "";
                         System.Diagnostics.Process.Start(info);
                     }
                 }
-            } catch (System.Exception EXggg) {
-                if (EXggg.Message.Contains("being used")) {
+            } catch (System.Exception EX2) {
+                if (EX2.Message.Contains("being used")) {
                 } else {
                 }
             }
