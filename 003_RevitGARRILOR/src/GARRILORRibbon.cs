@@ -474,8 +474,8 @@ namespace Revit.GARRILOR
 
                 if (MyUpdatesAvailableIndex == 0) {
                 } else {
-                    DialogResult printDlgResult = System.Windows.Forms.MessageBox.Show("New features for Contoso Tools for Revit are now available.  Would you like to update now?\n\nRelease notes are available using the documentation button or on www.contoso.example", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
-                    if (printDlgResult == System.Windows.Forms.DialogResult.Yes) {
+                    DialogResult updateResult = System.Windows.Forms.MessageBox.Show("New features for Contoso Tools for Revit are now available.  Would you like to update now?\n\nRelease notes are available using the documentation button or on www.contoso.example", "RF Tools Update", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1);
+                    if (updateResult == System.Windows.Forms.DialogResult.Yes) {
                         ManualUpdatesCheck.StartWebUpdater();
                     } else {
                         // User selected No
